@@ -1,0 +1,51 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents LblRadioStatus As Label
+    Friend WithEvents Label3 As Label
+    Friend WithEvents Label5 As Label
+    Friend WithEvents Label6 As Label
+    Friend WithEvents LblVFOA As Label
+    Friend WithEvents LblVFOB As Label
+    Friend WithEvents tray As NotifyIcon
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents ToolStripMenuItemOnTop As ToolStripMenuItem
+    Friend WithEvents ListenerWatchDog As Timer
+    Friend WithEvents Timer2 As Timer
+    Friend WithEvents Label1 As Label
+    Friend WithEvents tbCall As TextBox
+    Friend WithEvents dtQSODateTime As DateTimePicker
+    Friend WithEvents TimerQSOTime As Timer
+    Friend WithEvents LabelDate As Label
+    Friend WithEvents LabelTime As Label
+    Friend WithEvents DataGridViewLog As DataGridView
+    Friend WithEvents lblMode As Label
+    Friend WithEvents lblSplit As Label
+    Friend WithEvents lblTXFreq As System.Windows.Forms.Label
+    Friend WithEvents lblRXFreq As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents tbRSTRec As System.Windows.Forms.TextBox
+    Friend WithEvents tbRSTSent As System.Windows.Forms.TextBox
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents lblMsg As System.Windows.Forms.Label
+    Friend WithEvents TimerMsg As System.Windows.Forms.Timer
+    Friend WithEvents ToolStripMenuItemSetup As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItemExit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItemAbout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents lblLoadedAdifFile As System.Windows.Forms.Label
+    Friend WithEvents ToolStripMenuItemMini As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents lblUDPinfo As System.Windows.Forms.Label
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents LblMsgCounter As System.Windows.Forms.Label
+    Friend WithEvents pbTimePlay As System.Windows.Forms.PictureBox
+    Friend WithEvents pbTimeStop As System.Windows.Forms.PictureBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents tbName As System.Windows.Forms.TextBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents tbQTH As System.Windows.Forms.TextBox
+    Friend WithEvents pbClear As System.Windows.Forms.PictureBox
+    Friend WithEvents TimerReconnectTelnet As System.Windows.Forms.Timer
+    Friend WithEvents lblTelnetInfo As System.Windows.Forms.Label
+    Friend WithEvents lblSendSpot As System.Windows.Forms.Label
+End Class
