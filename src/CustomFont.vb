@@ -19,7 +19,9 @@ Module CustomFont
                     ' the whole process and must outlive every Font made from it.
                     If (_pfcAnonymous Is Nothing) Then LoadFont(fontname)
                     ' Each call returns a new Font, which the caller owns and should dispose.
-                    Return New Font(_pfcAnonymous.Families(0), Size, style)
+                    ' libgdiplus (Mono) cannot measure a font of a private collection; there the
+                    ' installed family of the same name stands in.
+                    Return New Font(If(Type.GetType("Mono.Runtime") Is Nothing, _pfcAnonymous.Families(0), New FontFamily(_pfcAnonymous.Families(0).Name)), Size, style)
                 Case Else : Return Nothing
             End Select
         End Get

@@ -138,6 +138,15 @@ Partial Public Class Form1
 
     End Sub
 
+    ''' <summary>
+    ''' A QSO received over UDP gets its country (with the cached QRZ data of its call, where there is
+    ''' some) and is stored in SQLite like a QSO logged here.
+    ''' </summary>
+    Public Sub SaveIncomingQsoCountry(qso As LogData)
+        CountryService.Enrich(qso, QrzLookup.GetCachedLookup(qso.Callsign))
+        dbLogger.WriteQSOToSQLiteNonBlocking(qso)
+    End Sub
+
 
     Public Sub WriteAdifFile(filename As String, sendUDP As Boolean)
 
@@ -561,7 +570,7 @@ Partial Public Class Form1
             End If
 
             ' Non-blocking update
-            Task.Run(Function() dbLogger.UpdateQSOFieldAsync(id, columnName, If(value Is Nothing, DBNull.Value, value)))
+            Task.Run(Sub() dbLogger.UpdateQSOField(id, columnName, If(value Is Nothing, DBNull.Value, value)))
         Catch ex As Exception
             Logger.WriteDebug($"Form1.DataGridViewLog_CellValueChanged() error: {ex.Message}", 2)
         End Try

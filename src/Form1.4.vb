@@ -658,8 +658,8 @@ Partial Public Class Form1
             Dim qrzaddr As String = ""
             Dim qrzlocator As String = ""
 
-            Dim qrzdata As Dictionary(Of String, String) = getQRZData(qrzcallsign)
-            Dim e As String = myGetDicValue(qrzdata, "error")
+            Dim qrzdata As Dictionary(Of String, String) = QrzLookup.GetQrzData(qrzcallsign)
+            Dim e As String = QrzLookup.myGetDicValue(qrzdata, "error")
 
             ' Only an error text containing "incorrect" aborts the lookup. Any other error value
             ' falls through and fills the fields from whatever data came back.
@@ -670,12 +670,12 @@ Partial Public Class Form1
                 Exit Sub
             End If
 
-            Dim fname As String = myGetDicValue(qrzdata, "fname")
-            Dim lastname As String = myGetDicValue(qrzdata, "name")
-            Dim addr1 As String = myGetDicValue(qrzdata, "addr2")
-            Dim country As String = myGetDicValue(qrzdata, "country")
+            Dim fname As String = QrzLookup.myGetDicValue(qrzdata, "fname")
+            Dim lastname As String = QrzLookup.myGetDicValue(qrzdata, "name")
+            Dim addr1 As String = QrzLookup.myGetDicValue(qrzdata, "addr2")
+            Dim country As String = QrzLookup.myGetDicValue(qrzdata, "country")
 
-            qrzlocator = myGetDicValue(qrzdata, "grid")
+            qrzlocator = QrzLookup.myGetDicValue(qrzdata, "grid")
 
             If Not String.IsNullOrEmpty(qrzlocator) Then
 

@@ -18,13 +18,13 @@ Partial Public Class Form1
     Private Sub StartBackgroundLoad()
         Try
             Logger.WriteDebug("Form1: Background load of full QSO list started", 0) ' send to debug log
-            Dim newQsoList As List(Of LogData) = dbLogger.LoadAllQSOs_List(0)
+            Dim newQsoList As List(Of QSOEntry) = dbLogger.LoadAllQSOs_List(0)
             Logger.WriteDebug("Form1: Background load finished (" & newQsoList.Count & " QSOs)", 0) ' send to debug log
             ' Marshal result back to UI thread (form was created on main thread, Me.Invoke is safe)
             Me.Invoke(Sub()
                           ' Clear the QsoList
                           QsoList.Clear()
-                          For Each qsodata As LogData In newQsoList
+                          For Each qsodata As QSOEntry In newQsoList
                               QsoList.Add(qsodata)
                           Next
                           ' Raised on the UI thread after the list is fully refilled, so the
@@ -78,6 +78,9 @@ Partial Public Class Form1
         Private _guid As String ' GUID of the QSO (if available)
         Private _comment As String ' Comment for the QSO (if available)
         Private _antaz As String ' AntAZ to help the Compass (if available)
+        Public Property DXCC As String = ""
+        Public Property COUNTRY As String = ""
+        Public Property CountrySource As String = ""
 
         ''' <summary>
         ''' Stored as given; only the getter returns upper case.

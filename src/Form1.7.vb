@@ -42,7 +42,7 @@ Partial Public Class Form1
             Logger.WriteDebug("Form1: ReadSQLiteAndDisplayInGrid() start", 0)
 
             ' First get total count quickly
-            Dim totalCount As Integer = Await Task.Run(Function() dbLogger.GetQSOCount())
+            Dim totalCount As Integer = Await Task.Run(Function() dbLogger.GetTotalQsoCount())
 
             ' Load data into memory
             Dim fullList As List(Of QSOEntry) = Await Task.Run(Function() dbLogger.LoadAllQSOs_List(If(maxRows > 0, maxRows, pageSize)))

@@ -84,7 +84,7 @@ Public Class Logger
         End Try
     End Sub
 
-    Public Shared Sub WriteDebug(message As String, code As Integer)
+    Public Shared Sub WriteDebug(message As String, Optional code As Integer = 0)
         If DebugEnabled = False And DebugConsole = False Then Exit Sub
 
         Try

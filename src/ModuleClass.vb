@@ -12,6 +12,9 @@ Public Class QSOEntry
     Public Property RST_SENT As String
     Public Property NAME As String
     Public Property QTH As String
+    Public Property DXCC As String
+    Public Property COUNTRY As String
+    Public Property CountrySource As String
     Public Property COMMENT As String
     Public Property STATION_CALLSIGN As String
     Public Property ANT_AZ As String

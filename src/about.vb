@@ -18,7 +18,7 @@ Public Class about
             Handles LinkLabel1.LinkClicked
 
         ShellExecute(Me.Handle, "open", "https://www.zenridor.example/twigger/", _
-        Nothing, Nothing, SW_SHOWNORMAL)
+        "", "", SW_SHOWNORMAL)
     End Sub
 
     Private Sub about_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -438,7 +438,7 @@ Module helper
     ''' </summary>
     ''' <param name="locator">The locator string (4 or 6 characters).</param>
     ''' <returns>Tuple containing latitude and longitude. Returns (999.0, 999.0) on error.</returns>
-    Function LocatorToLatLon(ByVal locator As String) As (Double, Double)
+    Function LocatorToLatLon(ByVal locator As String) As (Latitude As Double, Longitude As Double)
         Try
             ' Only 4 or 6 characters are decoded. Anything else, including 8-character locators,
             ' gives the (999, 999) sentinel, which lies outside every valid latitude and

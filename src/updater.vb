@@ -25,7 +25,7 @@ Public Class updater
 
 
     Private Sub LinkLabel1_Click(sender As Object, e As EventArgs) Handles LinkLabel1.Click
-        ShellExecute(Me.Handle, "open", "https://www.radio-tools.example/twigger/", Nothing, Nothing, SW_SHOWNORMAL)
+        ShellExecute(Me.Handle, "open", "https://www.radio-tools.example/twigger/", "", "", SW_SHOWNORMAL)
     End Sub
 
     Private Sub updater_Load(sender As Object, e As EventArgs) Handles MyBase.Load
