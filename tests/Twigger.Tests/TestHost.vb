@@ -2,6 +2,15 @@ Imports System.Collections.Concurrent
 Imports System.Threading
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestCollectionOrderer("Twigger.Tests.StartFirst", "Twigger.Tests")>
+
+''' <summary>The start test shows Form1 first, as the program starts; the others then share it.</summary>
+Public Class StartFirst
+    Implements Xunit.ITestCollectionOrderer
+    Public Function OrderTestCollections(collections As IEnumerable(Of Xunit.Abstractions.ITestCollection)) As IEnumerable(Of Xunit.Abstractions.ITestCollection) Implements Xunit.ITestCollectionOrderer.OrderTestCollections
+        Return collections.OrderBy(Function(c) Not c.DisplayName.EndsWith(".StartTests"))
+    End Function
+End Class
 
 ''' <summary>
 ''' Runs the program's forms on one UI thread, as the program does, and gives the tests its folder
