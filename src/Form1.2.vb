@@ -327,7 +327,7 @@ Partial Public Class Form1
                 qrzenabled = False
                 writeConnStatus("disabled", "", "QRZ")
             Else
-                qrzpwdecrypted = Encryptor.Decrypt(qrzpw, "zenridor")
+                qrzpwdecrypted = Encryptor.Decrypt(qrzpw, "ENCRYPTION_KEY_PLACEHOLDER")
                 ' "running" here only means credentials are present; nothing is contacted during
                 ' readIni.
                 writeConnStatus("running", "", "QRZ")
@@ -344,7 +344,7 @@ Partial Public Class Form1
             qrzUploadEncrypted = helper.INI_ReadValueFromFile("QRZ", "APIKey", "", inifile)
             ' The key is decrypted only when upload is enabled. Otherwise it is cleared, which
             ' UploadQSOToQRZ treats as no upload.
-            qrzapikey = Encryptor.Decrypt(qrzUploadEncrypted, "zenridor")
+            qrzapikey = Encryptor.Decrypt(qrzUploadEncrypted, "ENCRYPTION_KEY_PLACEHOLDER")
         Else
             qrzupload = False
             qrzapikey = ""
@@ -356,7 +356,7 @@ Partial Public Class Form1
             clublogupload = True
             clublogemail = helper.INI_ReadValueFromFile("Clublog", "Email", "", inifile)
             clublogPWEncrypted = helper.INI_ReadValueFromFile("Clublog", "Password", "", inifile)
-            clublogpassword = Encryptor.Decrypt(clublogPWEncrypted, "zenridor")
+            clublogpassword = Encryptor.Decrypt(clublogPWEncrypted, "ENCRYPTION_KEY_PLACEHOLDER")
         Else
             clublogupload = False
             clublogemail = ""
