@@ -275,6 +275,7 @@ Public Class TCICore
             ' ReceiveAsync.
             Logger.WriteDebug("TCICore: startListen() websocket NOT OPEN ... listener stopped", 2)
             listenerRunning = False
+            If Form1.commStateTCI Then Form1.Timer2.Start() 'dropped link: start automatic reconnect
         End Try
         Logger.WriteDebug("TCICore: startListen() websocket NOT OPEN ... listener stopped", 2)
         listenerRunning = False

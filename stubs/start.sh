@@ -15,4 +15,5 @@ mono stubs/TciServer/bin/Debug/net48/TciServer.exe 50001 /tmp/twigger/tci.in < /
 mono stubs/ClusterServer/bin/Debug/net48/ClusterServer.exe 7300 > /tmp/twigger/cluster.log 2>&1 &
 mono stubs/WebServer/bin/Debug/net48/WebServer.exe 443 > /tmp/twigger/web.log 2>&1 &
 trap 'kill $(jobs -p) 2> /dev/null' EXIT
+export FONTCONFIG_FILE=$PWD/stubs/native/fonts.conf
 cd $out && MONO_IOMAP=all mono Twigger.exe
