@@ -211,8 +211,9 @@ Partial Public Class Form1
 
         ' STOP OMNIRIG (if enabled, it should start below in initApp())
         If restartOmniRig = True Then
-            ' Nothing is stopped here. The old OmniR is replaced by a fresh one, and initApp then
-            ' sets OurRigNo and calls StartOmniRig on the new instance.
+            ' The old OmniR lets go of the engine and its events, is replaced by a fresh one, and
+            ' initApp then sets OurRigNo and calls StartOmniRig on the new instance.
+            MyOmniRig.StopOmniRig()
             MyOmniRig = New OmniR(Me)
         End If
 

@@ -577,15 +577,15 @@ Public Class settings
             INI_WriteValueToFile("OmniRig", "RigNr", "2", Form1.inifile)
             omnirignr = "2"
         End If
-        ' Both flags are cleared first and then set only for the connection that changed. Old TCI
-        ' and new OmniRig sets restartOmniRig only. OmniRig on rig 1 changed to rig 2 sets
+        ' Both flags are cleared first and then set only for the connection that changed. A switch
+        ' of connection sets both, so the old one stops. OmniRig on rig 1 changed to rig 2 sets
         ' restartOmniRig and clears restartTCI. TCI at the same IP and port sets neither.
         Form1.restartTCI = False
         Form1.restartOmniRig = False
-        If oldRadionConn <> radioConn And radioConn = "TCI" Then
+        If oldRadionConn <> radioConn Then
             Form1.restartTCI = True
         End If
-        If oldRadionConn <> radioConn And radioConn = "OmniRig" Then
+        If oldRadionConn <> radioConn Then
             Form1.restartOmniRig = True
         End If
         If radioConn = "TCI" And oldRadionConn = "TCI" Then
