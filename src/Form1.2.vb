@@ -306,11 +306,15 @@ Partial Public Class Form1
         If dbugi = "1" Then
             debugLog = True
             consoleout.Show()
+            Logger.DebugEnabled = True
+            Logger.DebugConsole = True
             Dim prgversion As String = Application.ProductVersion
             Logger.WriteDebug("Form1: Load() Start Debug", 0)
             Logger.WriteDebug("Form1: Load() Version: " & prgversion, 0)
         Else
             debugLog = False
+            Logger.DebugEnabled = False
+            Logger.DebugConsole = False
             consoleout.Hide()
         End If
 
