@@ -277,9 +277,9 @@ Partial Public Class Form1
 
         ' Remove the Program from the windows taskbar
         If HideTray = "1" Then
-            ' HideInTaskbar is only ever set True here; reading "0" does not reset an earlier
-            ' True.
             Me.HideInTaskbar = True
+        Else
+            Me.HideInTaskbar = False
         End If
 
         ' The settings form opens whenever the TCI IP, TCI port or callsign is empty, whatever
