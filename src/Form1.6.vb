@@ -271,6 +271,8 @@ Partial Public Class Form1
     ' design elements
 
     Private Async Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        ' Mono raises Load again when ShowInTaskbar remakes the window; the start runs only once.
+        If mutex IsNot Nothing Then Exit Sub
         ' check if app is already running in this directory
         Dim appPath As String = Path.GetDirectoryName(Application.ExecutablePath)
         ' The name joins a hash of the program folder with the process name, so a copy started
