@@ -469,7 +469,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub ToolStripMenuItemExit_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItemExit.Click
-        Application.Exit()
+        Close()
     End Sub
 
     Private Sub ToolStripMenuItemAbout_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItemAbout.Click
