@@ -1,0 +1,385 @@
+Imports System.Reflection
+Imports Xunit.Abstractions
+
+' Form1 loads once a process, so the start test must run before any other test shows it.
+<Assembly: TestCollectionOrderer("Twigger.Tests.StartTestsFirst", "Twigger.Tests")>
+
+Public Class StartTestsFirst
+    Implements ITestCollectionOrderer
+
+    Public Function OrderTestCollections(collections As IEnumerable(Of ITestCollection)) As IEnumerable(Of ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return collections.OrderBy(Function(c) Not c.DisplayName.Contains("StartTests"))
+    End Function
+End Class
+
+''' <summary>
+''' The program's own windows: Setup, the mini window, the tray icon and menu, the main menu, About
+''' with the donation key, the debug console and the saved window positions.
+''' </summary>
+Public Class WindowsTests
+    Private Shared ReadOnly BaseIni As String() = {"General|Callsign=DL9WIN", "General|RadioConn=TCI", "General|IsDataMigrated=1",
+        "General|Locator=JO62QM", "TCI|IP=127.0.0.1", "TCI|Port=1", "UDP|IP=127.0.0.1", "UDP|Port=12060", "Misc|Debug=0"}
+    Private Shared ReadOnly LeftButton As New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)
+
+    ''' <summary>Writes the base INI with the given entries instead of its own, shows the main window
+    ''' and reads the INI the way the program applies it (readIni).</summary>
+    Private Shared Sub StartWith(ParamArray entries As String())
+        Dim keys = entries.Select(Function(e) e.Split("="c)(0)).ToList()
+        WriteIni(BaseIni.Where(Function(b) Not keys.Contains(b.Split("="c)(0))).Concat(entries).ToArray())
+        OnUi(Sub() Forms.Form1.Show())
+        Assert.True(WaitFor(Function() Forms.Form1.lblCountryCount.Text.StartsWith("Countries loaded: ")))
+        OnUi(Sub() Forms.Form1.readIni())
+    End Sub
+
+    Private Shared Function Ini(section As String, key As String) As String
+        Return helper.INI_ReadValueFromFile(section, key, "", IniFile)
+    End Function
+
+    ''' <summary>Raises a control's event (OnClick, OnMouseDown, …) as a click or press would.</summary>
+    Private Shared Sub Fire(c As Control, name As String, e As EventArgs)
+        GetType(Control).GetMethod("On" & name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {e})
+    End Sub
+
+    ''' <summary>Calls a form's own (private) event handler.</summary>
+    Private Shared Sub CallHandler(target As Object, handler As String, e As EventArgs)
+        target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, e})
+    End Sub
+
+    ''' <summary>Reads the texts of message boxes (TestHost keeps only their captions) and answers them
+    ''' as TestHost does; types the given answers into input boxes.</summary>
+    Private Class DialogReader
+        Implements IMessageFilter
+        Public ReadOnly Texts As New List(Of String)
+        Public ReadOnly Answers As New Queue(Of String)
+
+        Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
+            For Each f In Application.OpenForms.OfType(Of Form)().Where(Function(x) x.Modal AndAlso x.Tag Is Nothing).ToList()
+                Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                Dim box = f.Controls.OfType(Of TextBox)().FirstOrDefault()
+                If text IsNot Nothing Then
+                    f.Tag = Texts
+                    Texts.Add(CStr(text.GetValue(f)))
+                    f.DialogResult = If(f.AcceptButton IsNot Nothing, DialogResult.Yes, DialogResult.Cancel)
+                ElseIf box IsNot Nothing AndAlso Answers.Count > 0 Then
+                    f.Tag = Texts
+                    box.Text = Answers.Dequeue()
+                    f.DialogResult = DialogResult.OK
+                End If
+            Next
+            Return False
+        End Function
+    End Class
+
+    ''' <summary>Runs action on the UI thread, answering its input boxes, and returns the text of its
+    ''' last message box. Runs it again when TestHost closed one of its boxes first.</summary>
+    Private Shared Function Say(action As Action, ParamArray answers As String()) As String
+        For attempt = 1 To 4
+            Dim reader As New DialogReader
+            Array.ForEach(answers, AddressOf reader.Answers.Enqueue)
+            OnUi(Sub()
+                     Application.AddMessageFilter(reader)
+                     Try
+                         action()
+                     Finally
+                         Application.RemoveMessageFilter(reader)
+                     End Try
+                 End Sub)
+            If reader.Answers.Count = 0 AndAlso reader.Texts.Count > 0 Then Return reader.Texts.Last()
+        Next
+        Return ""
+    End Function
+
+    <Fact>
+    Public Sub SetupLoadsTheIniRefusesEachBadValueAndSaves()
+        StartWith("OmniRig|RigNr=2", "Telnet|Host=127.0.0.1", "Telnet|Port=7398", "Misc|SpotComments=CQ~QRT")
+        OnUi(Sub()
+                 Forms.Form1.ToolStripMenuItemSetup.PerformClick()
+                 Dim f = Forms.settings
+                 Assert.True(f.Visible)
+                 Assert.Equal({"DL9WIN", "1", "JO62QM", "127.0.0.1", "DL9WIN", "12000"}, {f.tbCallsign.Text, f.tbTCIPort.Text, f.tbLocator.Text, f.tbTelnetHost.Text, f.tbTelnetUser.Text, f.tbPSTPort.Text})
+                 Assert.True(f.rbRadioConnTCI.Checked AndAlso f.rbRig2.Checked AndAlso Not f.cbEnableTelnet.Checked)
+                 Assert.Equal({"CQ", "QRT"}, f.tbSpotComments.Lines)
+             End Sub)
+
+        ' (check box to tick, field, bad value, message); each refusal keeps Setup open and restarts nothing
+        Dim cases = {
+            ("", "tbCallsign", "", "Please enter a callsign!"),
+            ("", "tbTCIPort", "", "Please enter IP address and port for TCI connection"),
+            ("cbEnableTelnet", "tbTelnetUser", "", "If telnet cluster is enabled, host/port/user are required!"),
+            ("", "tbTCIIP", "127.0.0.256", "IP for TCI 127.0.0.256 is not valid!"),
+            ("", "tbTCIPort", "x1", "Port TCI x1 is not valid!"),
+            ("cbEnableUDP", "tbUDPIP", "1.2.3", "IP for UDP 1.2.3 is not valid!"),
+            ("cbEnableUDP", "tbUDPPort", "p", "Port UDP p is not valid!"),
+            ("cbQRZenabled", "tbQRZPassword", "", "If QRZ.com query is enabled you need to enter user and password (will be stored encrypted)"),
+            ("cbQRZUpload", "tbQRZAPIKey", "", "In order to enable QRZ-Upload you have to provide an API key!"),
+            ("cbClublogEnabled", "tbClublogPassword", "", "In order to enable Clublog-Upload you have to provide an email address and password!"),
+            ("", "tbAdifPath", "/no/such/dir", "Selected adif path /no/such/dir is not valid or does not exist!"),
+            ("", "tbLocator", "JO6", "Locator has a wrong format!"),
+            ("cbEnablePST", "tbPSTPort", "p", "Port for PST-Rotator is not valid!"),
+            ("cbEnablePST", "tbPSTIP", "1.2.3.4.5", "IP address for PST-Rotator is not valid!"),
+            ("cbUDPReceive", "tbUDPReceiveIP", "", "If UDP receive is enabled we need: IP and Port"),
+            ("cbUDPReceive", "tbUDPReceivePort", "p", "Port for UDP receive is not valid!")}
+        For Each c In cases
+            Dim said = Say(Sub()
+                               Dim f = Forms.settings
+                               Dim box = f.Controls.Find(c.Item2, True)(0)
+                               Dim good = box.Text
+                               If c.Item1 <> "" Then CType(f.Controls.Find(c.Item1, True)(0), CheckBox).Checked = True
+                               box.Text = c.Item3
+                               f.btnSave.PerformClick()
+                               box.Text = good
+                               If c.Item1 <> "" Then CType(f.Controls.Find(c.Item1, True)(0), CheckBox).Checked = False
+                           End Sub)
+            Assert.Equal(c.Item4, said)
+            OnUi(Sub() Assert.True(Forms.settings.Visible AndAlso Form1.myCallsign = "DL9WIN", c.Item4))
+        Next
+
+        ' a good save closes Setup, stores the values and applies them; spot comments one a line
+        OnUi(Sub()
+                 Dim f = Forms.settings
+                 f.tbCallsign.Text = "dl7new"
+                 f.tbSpotComments.Lines = {"CQ", "", "CQ DX", " "}
+                 f.btnSave.PerformClick()
+                 Assert.True(f.IsDisposed)
+                 Assert.Equal("DL7NEW", Form1.myCallsign)
+                 Assert.Equal({"CQ", "CQ DX"}, Forms.Form1.spotComments)
+             End Sub)
+        Assert.Equal("CQ~CQ DX", Ini("Misc", "SpotComments"))
+        Assert.Equal("DL7NEW", Ini("General", "Callsign"))
+    End Sub
+
+    <Fact>
+    Public Sub SetupSaveRestartsOnlyTheConnectionsThatChanged()
+        StartWith("Telnet|Host=127.0.0.1", "Telnet|Port=7398", "Telnet|User=DL9WIN")
+        ' (change in Setup, restartTCI, restartOmniRig, telnetNeedsRestart)
+        Dim cases As (Action(Of settings), Boolean, Boolean, Boolean)() = {
+            (Sub(f) f.tbCallsign.Text = "DL9WIN", False, False, False),
+            (Sub(f) f.tbTCIPort.Text = "2", True, False, False),
+            (Sub(f) f.tbTelnetHost.Text = "127.0.0.2", False, False, True),
+            (Sub(f) f.rbRadioConnOmniRig.Checked = True, True, True, False),
+            (Sub(f) f.rbRig2.Checked = True, False, True, False),
+            (Sub(f) f.cbEnableTelnet.Checked = True, False, False, True),
+            (Sub(f) f.rbRadioConnTCI.Checked = True, True, False, False)}
+        For Each c In cases
+            OnUi(Sub()
+                     Dim f = Forms.settings
+                     f.Show()
+                     c.Item1(f)
+                     f.btnSave.PerformClick()
+                     Assert.True(f.IsDisposed)
+                     Assert.Equal((c.Item2, c.Item3, c.Item4), (Forms.Form1.restartTCI, Forms.Form1.restartOmniRig, Forms.Form1.telnetNeedsRestart))
+                 End Sub)
+        Next
+        StartWith()
+        OnUi(Sub() Forms.Form1.TelnetCluster.StopTelnet())
+    End Sub
+
+    <Fact>
+    Public Sub MiniKeepsFieldsInStepShowsMainAndSetupResizesAndClosesAsSet()
+        StartWith("Misc|HideOnClose=1")
+        OnUi(Sub()
+                 Dim m = Forms.mini
+                 m.Show()
+                 m.tbCall.Text = "dk1abc"
+                 Assert.Equal("DK1ABC", Forms.Form1.tbCall.Text)
+                 Forms.Form1.tbName.Text = "Hans"
+                 Assert.Equal("Hans", m.tbName.Text)
+                 Forms.Form1.clearQSOData()
+
+                 Forms.Form1.Hide()
+                 Fire(m.pbMain, "Click", EventArgs.Empty)
+                 Assert.True(Forms.Form1.Visible)
+                 Fire(m.pbSettings, "Click", EventArgs.Empty)
+                 Assert.True(Forms.settings.Visible)
+                 Forms.settings.Close()
+
+                 ' the corner grip follows the mouse; the move icon hands the drag to Windows (user32)
+                 Dim before = m.Size
+                 Cursor.Position = New Point(400, 400)
+                 Fire(m.pbResize, "MouseDown", LeftButton)
+                 Cursor.Position = New Point(430, 420)
+                 Fire(m.pbResize, "MouseMove", LeftButton)
+                 Fire(m.pbResize, "MouseUp", LeftButton)
+                 Assert.Equal(New Size(before.Width + 30, before.Height + 20), m.Size)
+                 Fire(m.pbMove, "MouseDown", LeftButton)
+
+                 Fire(m.pbClose, "Click", EventArgs.Empty)
+                 Assert.False(m.Visible Or m.IsDisposed)
+             End Sub)
+        StartWith("Misc|HideOnClose=0")
+        OnUi(Sub()
+                 Dim m = Forms.mini
+                 m.Show()
+                 Fire(m.pbClose, "Click", EventArgs.Empty)
+                 Assert.True(m.IsDisposed)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OnTopAndWindowPositionsAreSavedAndRestored()
+        StartWith("Misc|OnTop=0", "Misc|MiniOnTop=0")
+        OnUi(Sub()
+                 Dim main = Forms.Form1
+                 Assert.False(main.TopMost)
+                 main.ToolStripMenuItemOnTop.PerformClick()
+                 Assert.True(main.TopMost)
+                 Assert.Equal("1", Ini("Misc", "OnTop"))
+                 main.TopMost = False
+                 main.readIni()
+                 Assert.True(main.TopMost)
+                 main.ToolStripMenuItemOnTop.PerformClick()
+                 Assert.Equal("0", Ini("Misc", "OnTop"))
+
+                 Dim m = Forms.mini
+                 m.Show()
+                 Assert.False(m.TopMost)
+                 Fire(m.pbOnTopInactive, "Click", EventArgs.Empty)
+                 Assert.Equal("1", Ini("Misc", "MiniOnTop"))
+                 m.Location = New Point(321, 234)
+                 Assert.Equal("321", Ini("Geometry-mini", "Left"))
+                 m.Size = New Size(330, 140)
+                 m.Close()
+                 m = Forms.mini
+                 m.Show()
+                 Assert.Equal(New Rectangle(321, 234, 330, 140), m.Bounds)
+                 Assert.True(m.TopMost AndAlso m.pbOnTopActive.Visible AndAlso Not m.pbOnTopInactive.Visible)
+                 Fire(m.pbOnTopActive, "Click", EventArgs.Empty)
+                 Assert.Equal("0", Ini("Misc", "MiniOnTop"))
+                 m.Close()
+
+                 main.Location = New Point(123, 45)
+                 CallHandler(main, "Form1_FormClosed", New FormClosedEventArgs(CloseReason.UserClosing))
+                 Assert.Equal({"123", "45"}, {Ini("Geometry-Form1", "Left"), Ini("Geometry-Form1", "Top")})
+                 main.Location = New Point(10, 10)
+                 main.RestorePosition(main, Application.ProductName)
+                 Assert.Equal(New Point(123, 45), main.Location)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TrayIconShowsMainAndItsMenuCentersAndOpensSetupAndAbout()
+        StartWith()
+        OnUi(Sub()
+                 Dim main = Forms.Form1
+                 main.Hide()
+                 CallHandler(main, "tray_MouseClick", LeftButton)
+                 Assert.True(main.Visible)
+                 main.Hide()
+                 CallHandler(main, "tray_DoubleClick", EventArgs.Empty)
+                 Assert.True(main.Visible)
+
+                 CallHandler(main, "tray_MouseClick", New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+                 Dim t = Forms.trayform
+                 Assert.True(t.Visible AndAlso t.traymenu.Visible)
+                 main.Location = New Point(0, 0)
+                 t.ToolStripMenuItemCenter.PerformClick()
+                 Dim screen = System.Windows.Forms.Screen.FromPoint(Cursor.Position).Bounds
+                 Assert.InRange(main.Left * 2 + main.Width - screen.Width, -1, 1)
+                 Assert.InRange(main.Top * 2 + main.Height - screen.Height, -1, 1)
+                 t.ToolStripMenuItemSettings.PerformClick()
+                 Assert.True(Forms.settings.Visible)
+                 Forms.settings.Close()
+                 t.ToolStripMenuItemAbout.PerformClick()
+                 Assert.True(Forms.about.Visible)
+                 Forms.about.Close()
+                 main.Hide()
+                 t.ToolStripMenuItemShowMain.PerformClick()
+                 Assert.True(main.Visible AndAlso t.IsDisposed)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub MainMenuOpensMiniAndAboutExitAsksForAnUnsavedCallAndHideSettingsHide()
+        StartWith("Misc|HideOnClose=0")
+        OnUi(Sub()
+                 Dim main = Forms.Form1
+                 main.ToolStripMenuItemMini.PerformClick()
+                 Assert.True(Forms.mini.Visible)
+                 main.ToolStripMenuItemMini.PerformClick()
+                 Assert.True(Forms.mini.ShowBorder)
+                 Forms.mini.Close()
+                 main.ToolStripMenuItemAbout.PerformClick()
+                 Assert.True(Forms.about.Visible AndAlso Forms.about.TopMost)
+                 Forms.about.Close()
+                 main.tbCall.Text = "DK1ABC"
+             End Sub)
+        ' Exit closes the main window; its FormClosing asks first when a call was not saved
+        Dim closing As New FormClosingEventArgs(CloseReason.UserClosing, False)
+        Assert.Equal("QSO not saved. Do you want to exit anyway?", Say(Sub() CallHandler(Forms.Form1, "Form1_FormClosing", closing)))
+
+        StartWith("Misc|HideOnClose=1", "Misc|HideInTaskbar=1", "Misc|HideMain=1")
+        OnUi(Sub()
+                 Dim main = Forms.Form1
+                 main.clearQSOData()
+                 closing = New FormClosingEventArgs(CloseReason.UserClosing, False)
+                 CallHandler(main, "Form1_FormClosing", closing)
+                 Assert.True(closing.Cancel AndAlso Not main.Visible)
+                 main.Show()
+                 CallHandler(main, "Form1_Shown", EventArgs.Empty)
+                 Assert.False(main.Visible)
+                 main.Show()
+                 main.ShowInTaskbar = True
+                 Assert.True(main.HideInTaskbar)
+             End Sub)
+        ' (minimizing needs a window manager; Xvfb has none) a Setup save without the flag clears it
+        StartWith()
+        OnUi(Sub() Assert.False(Forms.Form1.HideInTaskbar))
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheVersionAndStoresOnlyAValidDonationKey()
+        StartWith()
+        OnUi(Sub()
+                 Forms.Form1.ToolStripMenuItemAbout.PerformClick()
+                 Dim version = GetType(Form1).Assembly.GetCustomAttribute(Of AssemblyInformationalVersionAttribute)().InformationalVersion
+                 Assert.Equal("V " & version, Forms.about.Controls.OfType(Of RotatedLabel)().Single().Text)
+             End Sub)
+        Dim enterKey = Sub()
+                           Forms.about.Show()
+                           Forms.about.Button1.PerformClick()
+                       End Sub
+        Assert.Equal("Sorry the entered key is not valid!", Say(enterKey, "DL9WIN", "0BADC0DE"))
+        Assert.Equal({"0", ""}, {Ini("General", "KeyValid"), Ini("General", "KeyValue")})
+        OnUi(Sub() Assert.True(Forms.Form1.pbDonate.Visible AndAlso Not Forms.about.Visible))
+
+        ' the other branch, with the key the program's own rule gives for the call
+        Dim key = helper.GenerateKey("DL9WIN", GetType(Form1).Assembly.GetCustomAttribute(Of AssemblyProductAttribute)().Product)
+        Assert.StartsWith("Key is valid.", Say(enterKey, "dl9win", key))
+        Assert.Equal({"1", key, "dl9win"}, {Ini("General", "KeyValid"), Ini("General", "KeyValue"), Ini("General", "KeyCallsign")})
+        OnUi(Sub() Assert.True(Not Forms.Form1.pbDonate.Visible AndAlso Forms.Form1.LblCallsign.Text = "DL9WIN"))
+
+        ' a stored key that does not fit its callsign is dropped at the next start
+        helper.INI_WriteValueToFile("General", "KeyCallsign", "DL1OTHER", IniFile)
+        OnUi(Sub() Forms.Form1.readIni())
+        Assert.Equal({"0", ""}, {Ini("General", "KeyValid"), Ini("General", "KeyValue")})
+        OnUi(Sub() Assert.True(Forms.Form1.pbDonate.Visible))
+    End Sub
+
+    <Fact>
+    Public Sub DebugShowsColouredLinesInTheConsoleAndWritesTheLogFile()
+        StartWith()
+        StartWith("Misc|Debug=1")
+        OnUi(Sub()
+                 Logger.WriteDebug("probe one", 1)
+                 Dim rt = Forms.consoleout.rtConsole
+                 Assert.True(Forms.consoleout.Visible)
+                 rt.Select(rt.Text.IndexOf("probe one"), 9)
+                 Assert.Equal(Color.Lime.ToArgb(), rt.SelectionColor.ToArgb())
+                 Forms.consoleout.Close()
+                 Logger.WriteDebug("probe two", 1)
+                 Assert.False(Forms.consoleout.Visible)
+             End Sub)
+        Dim file = Directory.GetFiles(Path.Combine(TestHost.Dir, "Logs")).Max()
+        Using reader As New StreamReader(New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            Dim text = reader.ReadToEnd()
+            Assert.Contains("probe one", text)
+            Assert.Contains("probe two", text)
+        End Using
+
+        StartWith()
+        OnUi(Sub()
+                 Logger.WriteDebug("probe three", 1)
+                 Assert.False(Forms.consoleout.Visible Or Logger.DebugEnabled)
+             End Sub)
+    End Sub
+End Class
