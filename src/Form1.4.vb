@@ -480,6 +480,8 @@ Partial Public Class Form1
     Private Sub Form1_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         ' Save Form Position Hidden to INI File
         SavePosition(Me, Application.ProductName)
+        ' As the tray menu's Exit does: an icon still shown at the end hangs Mono's shutdown.
+        tray.Visible = False
 
     End Sub
 
