@@ -540,6 +540,8 @@ Partial Public Class Form1
         'show right-click menu in Trayform
         If e.Button = MouseButtons.Right Then
             Logger.WriteDebug("trayicon - right mouse clicked", 0)
+            ' A tray form left open (no Deactivate without a window manager) shows no menu again.
+            trayform.Close()
             trayform.Show()
             trayform.Activate()
             ' The size is set after Show, which leaves the tray form at 1x1 pixels.
