@@ -250,6 +250,8 @@ Public Class WindowsTests
                  main.Location = New Point(123, 45)
                  CallHandler(main, "Form1_FormClosed", New FormClosedEventArgs(CloseReason.UserClosing))
                  Assert.Equal({"123", "45"}, {Ini("Geometry-Form1", "Left"), Ini("Geometry-Form1", "Top")})
+                 Assert.False(main.tray.Visible)
+                 main.tray.Visible = True
                  main.Location = New Point(10, 10)
                  main.RestorePosition(main, Application.ProductName)
                  Assert.Equal(New Point(123, 45), main.Location)
@@ -279,6 +281,11 @@ Public Class WindowsTests
                  t.ToolStripMenuItemSettings.PerformClick()
                  Assert.True(Forms.settings.Visible)
                  Forms.settings.Close()
+                 ' the next right click opens the menu again, also where the tray form was left open
+                 CallHandler(main, "tray_MouseClick", New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+                 Assert.True(t.IsDisposed)
+                 t = Forms.trayform
+                 Assert.True(t.Visible AndAlso t.traymenu.Visible)
                  t.ToolStripMenuItemAbout.PerformClick()
                  Assert.True(Forms.about.Visible)
                  Forms.about.Close()
