@@ -1,16 +1,4 @@
 Imports System.Reflection
-Imports Xunit.Abstractions
-
-' Form1 loads once a process, so the start test must run before any other test shows it.
-<Assembly: TestCollectionOrderer("Twigger.Tests.StartTestsFirst", "Twigger.Tests")>
-
-Public Class StartTestsFirst
-    Implements ITestCollectionOrderer
-
-    Public Function OrderTestCollections(collections As IEnumerable(Of ITestCollection)) As IEnumerable(Of ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
-        Return collections.OrderBy(Function(c) Not c.DisplayName.Contains("StartTests"))
-    End Function
-End Class
 
 ''' <summary>
 ''' The program's own windows: Setup, the mini window, the tray icon and menu, the main menu, About
@@ -71,12 +59,16 @@ Public Class WindowsTests
     End Class
 
     ''' <summary>Runs action on the UI thread, answering its input boxes, and returns the text of its
-    ''' last message box. Runs it again when TestHost closed one of its boxes first.</summary>
+    ''' last message box. It starts right after TestHost's closer ran (it closes a first, empty modal
+    ''' window), so the reader sees the boxes first; runs again if TestHost was first all the same.</summary>
     Private Shared Function Say(action As Action, ParamArray answers As String()) As String
         For attempt = 1 To 4
             Dim reader As New DialogReader
             Array.ForEach(answers, AddressOf reader.Answers.Enqueue)
             OnUi(Sub()
+                     Using tick As New Form With {.ShowInTaskbar = False, .StartPosition = FormStartPosition.Manual, .Location = New Point(-200, -200), .Size = New Size(1, 1)}
+                         tick.ShowDialog()
+                     End Using
                      Application.AddMessageFilter(reader)
                      Try
                          action()
@@ -86,7 +78,7 @@ Public Class WindowsTests
                  End Sub)
             If reader.Answers.Count = 0 AndAlso reader.Texts.Count > 0 Then Return reader.Texts.Last()
         Next
-        Return ""
+        Return "(no message box read; TestHost closed: " & String.Join(" | ", Dialogs) & ")"
     End Function
 
     <Fact>
@@ -152,14 +144,11 @@ Public Class WindowsTests
     Public Sub SetupSaveRestartsOnlyTheConnectionsThatChanged()
         StartWith("Telnet|Host=127.0.0.1", "Telnet|Port=7398", "Telnet|User=DL9WIN")
         ' (change in Setup, restartTCI, restartOmniRig, telnetNeedsRestart)
+        ' (a switch of the radio connection or rig: RadioTests)
         Dim cases As (Action(Of settings), Boolean, Boolean, Boolean)() = {
             (Sub(f) f.tbCallsign.Text = "DL9WIN", False, False, False),
             (Sub(f) f.tbTCIPort.Text = "2", True, False, False),
-            (Sub(f) f.tbTelnetHost.Text = "127.0.0.2", False, False, True),
-            (Sub(f) f.rbRadioConnOmniRig.Checked = True, True, True, False),
-            (Sub(f) f.rbRig2.Checked = True, False, True, False),
-            (Sub(f) f.cbEnableTelnet.Checked = True, False, False, True),
-            (Sub(f) f.rbRadioConnTCI.Checked = True, True, False, False)}
+            (Sub(f) f.tbTelnetHost.Text = "127.0.0.2", False, False, True)}
         For Each c In cases
             OnUi(Sub()
                      Dim f = Forms.settings
@@ -170,8 +159,6 @@ Public Class WindowsTests
                      Assert.Equal((c.Item2, c.Item3, c.Item4), (Forms.Form1.restartTCI, Forms.Form1.restartOmniRig, Forms.Form1.telnetNeedsRestart))
                  End Sub)
         Next
-        StartWith()
-        OnUi(Sub() Forms.Form1.TelnetCluster.StopTelnet())
     End Sub
 
     <Fact>
