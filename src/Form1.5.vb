@@ -184,9 +184,6 @@ Partial Public Class Form1
             ' Zusätzliche QRZ Abfrage
             qrzQuery(searchCall)
 
-            ' Check if the caller is already in the DGV
-            SearchInDataGridView(searchCall, rxBand)
-
             Dim callsignInfo = GetDetailsByCallsign(searchCall)
 
             ' This local shadows the locator field. getAzimuth still uses the field as the home
@@ -195,8 +192,7 @@ Partial Public Class Form1
             Dim azimuthInt As Integer
 
             ' A locator already in the box is never replaced. When the box is empty, the computed
-            ' bearing overwrites any azimuth copied from a previous QSO by SearchInDataGridView
-            ' just above.
+            ' bearing is shown; the azimuth of a previous QSO (SearchInDataGridView below) wins.
             If tbLocator.Text = vbNullString Then
                 tbLocator.Text = locator
                 ' getAzimuth returns 0 for an invalid locator, so 0 is shown in that case.
@@ -208,6 +204,9 @@ Partial Public Class Form1
                 ' Sync MiniForm with Form1
                 mini.tbAzimuth.Text = azimuthInt.ToString()
             End If
+
+            ' Check if the caller is already in the DGV
+            SearchInDataGridView(searchCall, rxBand)
 
         Catch ex As Exception
             Logger.WriteDebug($"searchTimer.Tick() exception: {ex.Message}", 2)
@@ -232,11 +231,11 @@ Partial Public Class Form1
             Dim todayUtc As String = DateTime.UtcNow.ToString("yyyyMMdd")
 
             ' The dupe rule is same callsign (case-insensitive), same band (exact match) and same
-            ' UTC day. QSO_DATE must therefore be stored as "yyyyMMdd", like 20240315. Only the
+            ' UTC day. QSO_DATE is compared as "yyyyMMdd", like 20240315. Only the
             ' in-memory QsoList is searched, not the database.
             Dim existingQSO As QSOEntry = QsoList.FirstOrDefault(Function(x) x.Callsign.Equals(searchCall, StringComparison.OrdinalIgnoreCase) AndAlso
                                                                x.BAND.Equals(searchBand) AndAlso
-                                                               x.QSO_DATE.Equals(todayUtc))
+                                                               x.QSO_DATE?.ToString("yyyyMMdd") = todayUtc)
 
             '------------------------------------------------------------------------------
 
