@@ -370,6 +370,7 @@ Partial Public Class Form1
     ' Aufgrund des Events über Inserts wird im Hauptlog mit der ID das Programm zum QSO gescrollt
     Private Sub OnQSOInserted(callsign As String, newId As Long)
         Logger.WriteDebug($"Form1.OnQSOInserted(): New QSO inserted ({callsign}), id={newId}", 1)
+        scrollTargetId = newId
         ' Insert events can arrive off the UI thread, so grid refreshes are posted to it.
         If Me.InvokeRequired Then
             ' Ensure we marshal the call to the UI thread so UI updates happen on the correct thread

@@ -116,6 +116,7 @@ Partial Public Class Form1
     Private Sub DataGridViewLog_DataBindingComplete(sender As Object, e As System.Windows.Forms.DataGridViewBindingCompleteEventArgs)
         Try
             ApplyGridFormatting()
+            UpdateQSOCount()
         Catch ex As Exception
             Logger.WriteDebug($"DataBindingComplete error: {ex.Message}", 2)
         End Try

@@ -314,9 +314,6 @@ Partial Public Class Form1
         ' prevent repeatedly sorting during addition of items.
         AddHandler DataGridViewLog.DataBindingComplete, AddressOf DataGridViewLog_DataBindingComplete
 
-        ' Setup cell formatting event
-        AddHandler DataGridViewLog.CellFormatting, AddressOf DataGridViewLog_CellFormatting
-
         ' add event to scroll to target Qso
         AddHandler LogFullyLoaded, Sub()
                                        ' A scrollTargetId of 0 or less means no row is waiting to
