@@ -601,6 +601,7 @@ Partial Public Class Form1
         DataGridViewLog.MultiSelect = True
         DataGridViewLog.ReadOnly = False
         DataGridViewLog.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
+        DataGridViewLog.AllowUserToDeleteRows = False
         ' The grid ends read-only; rows are edited through the QSOEdit dialog opened by
         ' double-click.
         DataGridViewLog.ReadOnly = True

@@ -253,6 +253,8 @@ Partial Public Class Form1
             ' Marking the key handled stops the grid's own Delete handling after the confirmed
             ' delete.
             e.Handled = True
+        ElseIf e.Control AndAlso e.KeyCode = Keys.E Then
+            OpenQSOEditForRow(DataGridViewLog.CurrentRow)
         End If
     End Sub
 
