@@ -174,7 +174,7 @@ Partial Public Class Form1
             ' locator lookup.
             If tbCall.Text.Length < 3 Then Return
 
-            Dim rxBand As String = getBand(TCIinterface.RXFreq)
+            Dim rxBand As String = getBand(If(radioConn = "OmniRig", MyOmniRig.RXFreq, TCIinterface.RXFreq))
             ' This local shadows the public searchCall field, which is set only in
             ' tbCall_TextChanged.
             Dim searchCall As String = tbCall.Text.Trim().ToUpper()

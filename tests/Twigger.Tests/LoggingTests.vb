@@ -227,16 +227,25 @@ Public Class LoggingTests
             Threading.Thread.Sleep(300)
             Assert.Equal(If(c = "dl2dup", "Dupe 20M Time: 09:30:00", ""), OnUi(Function() Forms.Form1.lblMsg.Text))
         Next
-        ' without "use azimuth of previous QSO" the country data's azimuth stays
+        ' with OmniRig the band comes from its RX frequency; without "use azimuth of previous QSO"
+        ' the country data's azimuth stays
         OnUi(Sub()
+                 TCIinterface.parseTCI("vfo:0,0,0;")
+                 Forms.Form1.radioConn = "OmniRig"
+                 Forms.Form1.MyOmniRig.RXFreq = 14074
                  Forms.Form1.UseAZPrevQSO = False
                  Forms.Form1.clearQSOData()
+                 Forms.Form1.lblMsg.Text = ""
                  Forms.Form1.tbCall.Text = "DL2DUP"
              End Sub)
         Assert.True(WaitFor(Function() Forms.Form1.tbAzimuth.Text <> ""))
         Threading.Thread.Sleep(300)
+        Assert.Equal("Dupe 20M Time: 09:30:00", OnUi(Function() Forms.Form1.lblMsg.Text))
         Assert.NotEqual("123", OnUi(Function() Forms.Form1.tbAzimuth.Text))
-        OnUi(Sub() Forms.Form1.UseAZPrevQSO = True)
+        OnUi(Sub()
+                 Forms.Form1.radioConn = "TCI"
+                 Forms.Form1.UseAZPrevQSO = True
+             End Sub)
     End Sub
 
     <Fact>
