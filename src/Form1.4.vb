@@ -169,7 +169,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub UpdateQSOCount()
-        LblQSOCount.Text = "QSOs: " & DataGridViewLog.Rows.Count.ToString()
+        LblQSOCount.Text = "QSOs: " & QsoList.Count.ToString()
     End Sub
 
     Private Sub DataGridViewLog_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridViewLog.CellMouseClick

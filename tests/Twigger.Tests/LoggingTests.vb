@@ -287,7 +287,8 @@ Public Class LoggingTests
                  Assert.Equal("09:30:00", g.Rows(0).Cells("TIME_ON").FormattedValue)
                  Assert.Equal(14074.0.ToString("N3"), g.Rows(0).Cells("FREQ").FormattedValue)
                  Raise(g, "OnColumnHeaderMouseClick", New DataGridViewCellMouseEventArgs(g.Columns("Callsign").Index, -1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
-                 Assert.Equal("G0MMM,K1AAA,W1ZZZ", String.Join(",", g.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("Callsign").Value))))
+                 Assert.Equal("G0MMM,K1AAA,W1ZZZ", GridCalls())
+                 Assert.Equal("QSOs: 3", Forms.Form1.LblQSOCount.Text)
                  Raise(g, "OnColumnHeaderMouseClick", New DataGridViewCellMouseEventArgs(g.Columns("Callsign").Index, -1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
                  Assert.Equal("W1ZZZ", g.Rows(0).Cells("Callsign").Value)
              End Sub)
@@ -348,7 +349,7 @@ Public Class LoggingTests
                  g.Rows(1).Selected = True
                  g.Rows(2).Selected = True
                  Raise(g, "OnKeyDown", New KeyEventArgs(Keys.Delete))
-                 Assert.Equal("K1AAA,K4DDD", String.Join(",", g.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("Callsign").Value))))
+                 Assert.Equal("K1AAA,K4DDD", GridCalls())
                  Assert.Equal("QSOs: 2", Forms.Form1.LblQSOCount.Text)
                  g.CurrentCell = g.Rows(1).Cells(1)
                  Forms.Form1.ToolStripMenuItemDeleteQSO.PerformClick()
