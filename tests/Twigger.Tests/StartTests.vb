@@ -18,5 +18,14 @@ Public Class StartTests
              End Sub)
         Assert.True(WaitFor(Function() Forms.Form1.DataGridViewLog.Rows.Count = 1))
         OnUi(Sub() Assert.Equal("K1ABC", Forms.Form1.DataGridViewLog.Rows(0).Cells("Callsign").Value))
+
+        ' Without an INI the start opens the Setup window.
+        OnUi(Sub()
+                 helper.checkINIExists(Path.Combine(Dir, "missing.ini"))
+                 Assert.False(Forms.Form1.iniLoaded)
+                 Assert.True(Forms.settings.Visible)
+                 Forms.settings.Hide()
+                 helper.checkINIExists(IniFile)
+             End Sub)
     End Sub
 End Class
