@@ -24,7 +24,7 @@ Public Class StartTests
                  helper.checkINIExists(Path.Combine(Dir, "missing.ini"))
                  Assert.False(Forms.Form1.iniLoaded)
                  Assert.True(Forms.settings.Visible)
-                 Forms.settings.Hide()
+                 Forms.settings.Close()
                  helper.checkINIExists(IniFile)
              End Sub)
     End Sub

@@ -15,13 +15,15 @@ End Class
 ''' <summary>
 ''' Runs the program's forms on one UI thread, as the program does, and gives the tests its folder
 ''' (the INI, the SQLite log and the stand-ins' programs lie beside the test assembly).
-''' Message boxes and other modal windows that open during a call are closed and their texts kept.
+''' Message boxes and other modal windows that open during a call are closed (an input box gets the
+''' next of Answers) and their texts kept.
 ''' </summary>
 Public Module TestHost
     Public ReadOnly Dir As String = AppDomain.CurrentDomain.BaseDirectory
     Public ReadOnly IniFile As String = Path.Combine(Dir, "Twigger.ini")
     Public ReadOnly DbFile As String = Path.Combine(Dir, "twigger-log.sqlite")
     Public ReadOnly Dialogs As New ConcurrentQueue(Of String)
+    Public ReadOnly Answers As New ConcurrentQueue(Of String) ' typed into the input boxes that open
     Private ReadOnly work As New BlockingCollection(Of Action)
     Private ReadOnly uiThread As Thread = StartUiThread()
 
@@ -51,8 +53,17 @@ Public Module TestHost
     Private Sub CloseModalWindows()
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If f.Modal AndAlso Not TypeOf f Is QSOEdit AndAlso Not TypeOf f Is export Then
-                Dialogs.Enqueue(f.Text & ": " & String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text)))
-                f.DialogResult = If(f.AcceptButton IsNot Nothing, DialogResult.Yes, DialogResult.Cancel)
+                ' Mono's message box draws its text itself and keeps it in a private field.
+                Dim message = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                Dim box = f.Controls.OfType(Of TextBox)().FirstOrDefault()
+                Dim answer As String = Nothing
+                Dialogs.Enqueue(f.Text & ": " & If(message IsNot Nothing, CStr(message.GetValue(f)), String.Join(" ", f.Controls.Cast(Of Control)().Select(Function(c) c.Text))))
+                If box IsNot Nothing AndAlso Answers.TryDequeue(answer) Then
+                    box.Text = answer
+                    f.DialogResult = DialogResult.OK
+                Else
+                    f.DialogResult = If(f.AcceptButton IsNot Nothing, DialogResult.Yes, DialogResult.Cancel)
+                End If
                 f.Close()
             End If
         Next

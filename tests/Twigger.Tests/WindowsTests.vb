@@ -33,52 +33,14 @@ Public Class WindowsTests
         target.GetType().GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(target, {target, e})
     End Sub
 
-    ''' <summary>Reads the texts of message boxes (TestHost keeps only their captions) and answers them
-    ''' as TestHost does; types the given answers into input boxes.</summary>
-    Private Class DialogReader
-        Implements IMessageFilter
-        Public ReadOnly Texts As New List(Of String)
-        Public ReadOnly Answers As New Queue(Of String)
-
-        Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
-            For Each f In Application.OpenForms.OfType(Of Form)().Where(Function(x) x.Modal AndAlso x.Tag Is Nothing).ToList()
-                Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                Dim box = f.Controls.OfType(Of TextBox)().FirstOrDefault()
-                If text IsNot Nothing Then
-                    f.Tag = Texts
-                    Texts.Add(CStr(text.GetValue(f)))
-                    f.DialogResult = If(f.AcceptButton IsNot Nothing, DialogResult.Yes, DialogResult.Cancel)
-                ElseIf box IsNot Nothing AndAlso Answers.Count > 0 Then
-                    f.Tag = Texts
-                    box.Text = Answers.Dequeue()
-                    f.DialogResult = DialogResult.OK
-                End If
-            Next
-            Return False
-        End Function
-    End Class
-
     ''' <summary>Runs action on the UI thread, answering its input boxes, and returns the text of its
-    ''' last message box. It starts right after TestHost's closer ran (it closes a first, empty modal
-    ''' window), so the reader sees the boxes first; runs again if TestHost was first all the same.</summary>
+    ''' last message box.</summary>
     Private Shared Function Say(action As Action, ParamArray answers As String()) As String
-        For attempt = 1 To 4
-            Dim reader As New DialogReader
-            Array.ForEach(answers, AddressOf reader.Answers.Enqueue)
-            OnUi(Sub()
-                     Using tick As New Form With {.ShowInTaskbar = False, .StartPosition = FormStartPosition.Manual, .Location = New Point(-200, -200), .Size = New Size(1, 1)}
-                         tick.ShowDialog()
-                     End Using
-                     Application.AddMessageFilter(reader)
-                     Try
-                         action()
-                     Finally
-                         Application.RemoveMessageFilter(reader)
-                     End Try
-                 End Sub)
-            If reader.Answers.Count = 0 AndAlso reader.Texts.Count > 0 Then Return reader.Texts.Last()
-        Next
-        Return "(no message box read; TestHost closed: " & String.Join(" | ", Dialogs) & ")"
+        While Dialogs.TryDequeue(Nothing) : End While
+        Array.ForEach(answers, AddressOf TestHost.Answers.Enqueue)
+        OnUi(action)
+        Dim last = Dialogs.LastOrDefault()
+        Return last?.Substring(last.IndexOf(": ") + 2)
     End Function
 
     <Fact>
