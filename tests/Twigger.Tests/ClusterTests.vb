@@ -117,9 +117,8 @@ Public Class ClusterTests
         Try
             ' Nobody listens yet: red, and TimerReconnectTelnet retries until the cluster is up.
             UseCluster("7484")
-            Dim ok = WaitFor(Function() Forms.Form1.lblTelnetInfo.Text = "Error connection to Telnet-Cluster 127.0.0.1:7484" AndAlso
-                                    Forms.Form1.lblTelnetInfo.ForeColor = Drawing.Color.OrangeRed AndAlso Forms.Form1.TimerReconnectTelnet.Enabled)
-            Assert.True(ok, OnUi(Function() "DIAG " & Forms.Form1.lblTelnetInfo.Text & "|" & Forms.Form1.lblTelnetInfo.ForeColor.ToString() & "|" & Forms.Form1.TimerReconnectTelnet.Enabled & "|" & Forms.Form1.TelnetCluster.connected & "|" & Forms.Form1.telnetport))
+            Assert.True(WaitFor(Function() Forms.Form1.lblTelnetInfo.Text = "Error connection to Telnet-Cluster 127.0.0.1:7484" AndAlso
+                                    Forms.Form1.lblTelnetInfo.ForeColor = Drawing.Color.OrangeRed AndAlso Forms.Form1.TimerReconnectTelnet.Enabled))
             own.Start()
             Assert.True(Green())
             Assert.True(own.Has("< DL9TST"))
@@ -139,7 +138,7 @@ Public Class ClusterTests
                      SpotWindow.Button1.PerformClick()
                      Assert.NotNull(SpotWindow) ' nothing sent, stays open
                  End Sub)
-            Assert.Single(DrainDialogs()) ' "Telnet-Cluster is offline. Unable to send spot"
+            Assert.Contains(DrainDialogs(), Function(d) d.EndsWith("Telnet-Cluster is offline. Unable to send spot"))
             OnUi(Sub() SpotWindow.Close())
 
             own.Start()
@@ -223,14 +222,16 @@ Public Class ClusterTests
     Public Sub FrequencySeparatorsAreConvertedForTheCluster()
         UseCluster(ClusterFixture.Port)
         Assert.True(Green())
-        For Each c In New String()() {({"14.074,50", "14074.50"}), ({"7185,5", "7185.5"}), ({"14074.5", "14074.5"}), ({"21074", "21074"})}
+        Dim cases = {({"14.074,50", "14074.50"}), ({"7185,5", "7185.5"}), ({"14074.5", "14074.5"}), ({"21074", "21074"})}
+        For i = 0 To cases.Length - 1
+            Dim c = cases(i), dx = "DK6FQ" & ChrW(65 + i)
             OnUi(Sub()
                      Forms.sendspot.Show()
-                     SpotWindow.tbCallsign.Text = "DK6FRQ"
+                     SpotWindow.tbCallsign.Text = dx
                      SpotWindow.tbFreq.Text = c(0)
                      SpotWindow.Button1.PerformClick()
                  End Sub)
-            Assert.True(cluster.Has("DL9TST < DX DK6FRQ " & c(1)))
+            Assert.True(WaitFor(Function() cluster.Log.Any(Function(l) l.EndsWith("DL9TST < DX " & dx & " " & c(1)))))
         Next
     End Sub
 
@@ -247,7 +248,7 @@ Public Class ClusterTests
                      SpotWindow.Button1.PerformClick()
                      Assert.NotNull(SpotWindow) ' stays open
                  End Sub)
-            Assert.Single(DrainDialogs()) ' "Callsign and frequency is required to send a spot!"
+            Assert.Contains(DrainDialogs(), Function(d) d.EndsWith("Callsign and frequency is required to send a spot!"))
         Next
         OnUi(Sub() SpotWindow.Close())
         Assert.DoesNotContain(cluster.Log, Function(l) l.Contains("DK7REF") OrElse l.Contains("< DX  14074"))
