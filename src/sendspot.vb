@@ -54,7 +54,7 @@ Public Class sendspot
 
 
         ' default freq is rx freq of connected radio
-        tbFreq.Text = TCIinterface.RXFreq.ToString("F2", CultureInfo.InvariantCulture)
+        tbFreq.Text = If(Form1.radioConn = "OmniRig", Form1.MyOmniRig.RXFreq, TCIinterface.RXFreq).ToString("F2", CultureInfo.InvariantCulture)
 
         ' Any other CallerForm value leaves the callsign empty. An empty call field falls back to
         ' the previous QSO label.

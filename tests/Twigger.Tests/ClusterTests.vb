@@ -179,16 +179,19 @@ Public Class ClusterTests
         Assert.True(cluster.Has("> DX de DL9TST:  7074.0  DK2XYZ  QRV now"))
         Assert.True(WaitFor(Function() SpotWindow() Is Nothing))
 
-        ' Mini window with an empty call field: the previous QSO's call.
+        ' Mini window with an empty call field: the previous QSO's call; with OmniRig its RX frequency.
         OnUi(Sub()
                  Forms.Form1.tbCall.Text = ""
                  Forms.mini.tbCall.Text = ""
                  Forms.mini.lblPrevQSO.Text = "DK3PRV"
+                 Forms.Form1.radioConn = "OmniRig"
+                 Forms.Form1.MyOmniRig.RXFreq = 3573.0
                  Click(Forms.mini.lblSendSpot)
+                 Forms.Form1.radioConn = "TCI"
                  Assert.Equal("DK3PRV", SpotWindow.tbCallsign.Text)
                  SpotWindow.Button1.PerformClick()
              End Sub)
-        Assert.True(cluster.Has("DL9TST < DX DK3PRV 7074.00"))
+        Assert.True(cluster.Has("DL9TST < DX DK3PRV 3573.00"))
 
         ' Grid context menu: the selected QSO's call and frequency (MHz in the log, kHz in the spot).
         Dim logger As New SQLiteLogger(DbFile)
