@@ -432,7 +432,7 @@ Partial Public Class Form1
                 currentReportIndexSent = 8
                 currentReportIndexRvd = 8
 
-            Case "CWU", "CWL"
+            Case "CWU", "CWL", "CW"
                 tbRSTRec.Text = "599"
                 tbRSTSent.Text = "599"
 

@@ -263,7 +263,7 @@ Public Class LoggingTests
                  Assert.Equal("59+5", f.tbRSTRec.Text) ' the mini window keeps its own step
                  For i = 1 To 20 : Raise(f.tbRSTSent, "OnKeyDown", New KeyEventArgs(Keys.Up)) : Next
                  Assert.Equal("59+30", f.tbRSTSent.Text)
-                 TCIinterface.parseTCI("modulation:0,cwu;")
+                 TCIinterface.parseTCI("modulation:0,cw;")
                  Assert.Equal("599", f.tbRSTSent.Text)
                  Assert.Equal("599", Forms.mini.tbRSTRec.Text)
                  TCIinterface.parseTCI("modulation:0,lsb;")
