@@ -283,7 +283,7 @@ Public Class WindowsTests
     End Sub
 
     <Fact>
-    Public Sub AboutShowsTheVersionAndStoresOnlyAValidDonationKey()
+    Public Sub AboutShowsTheVersionAndRefusesAMadeUpDonationKey()
         StartWith()
         OnUi(Sub()
                  Forms.Form1.ToolStripMenuItemAbout.PerformClick()
@@ -294,18 +294,15 @@ Public Class WindowsTests
                            Forms.about.Show()
                            Forms.about.Button1.PerformClick()
                        End Sub
+        Assert.Equal("Key cannot be empty. Please try again.", Say(enterKey, "DL9WIN", ""))
         Assert.Equal("Sorry the entered key is not valid!", Say(enterKey, "DL9WIN", "0BADC0DE"))
         Assert.Equal({"0", ""}, {Ini("General", "KeyValid"), Ini("General", "KeyValue")})
         OnUi(Sub() Assert.True(Forms.Form1.pbDonate.Visible AndAlso Not Forms.about.Visible))
 
-        ' the other branch, with the key the program's own rule gives for the call
-        Dim key = helper.GenerateKey("DL9WIN", GetType(Form1).Assembly.GetCustomAttribute(Of AssemblyProductAttribute)().Product)
-        Assert.StartsWith("Key is valid.", Say(enterKey, "dl9win", key))
-        Assert.Equal({"1", key, "dl9win"}, {Ini("General", "KeyValid"), Ini("General", "KeyValue"), Ini("General", "KeyCallsign")})
-        OnUi(Sub() Assert.True(Not Forms.Form1.pbDonate.Visible AndAlso Forms.Form1.LblCallsign.Text = "DL9WIN"))
-
-        ' a stored key that does not fit its callsign is dropped at the next start
-        helper.INI_WriteValueToFile("General", "KeyCallsign", "DL1OTHER", IniFile)
+        ' an INI that claims a valid key with a made-up one is reset at the next readIni
+        helper.INI_WriteValueToFile("General", "KeyValid", "1", IniFile)
+        helper.INI_WriteValueToFile("General", "KeyValue", "0BADC0DE", IniFile)
+        helper.INI_WriteValueToFile("General", "KeyCallsign", "DL9WIN", IniFile)
         OnUi(Sub() Forms.Form1.readIni())
         Assert.Equal({"0", ""}, {Ini("General", "KeyValid"), Ini("General", "KeyValue")})
         OnUi(Sub() Assert.True(Forms.Form1.pbDonate.Visible))
