@@ -492,17 +492,20 @@ Partial Public Class Form1
         'form1 is closing
 
 
+        ' Under Mono a change of ShowInTaskbar remakes the window: made before the hide, it stays hidden,
+        ' and a Manual start position keeps its place.
+        StartPosition = FormStartPosition.Manual
         If HideOnClose Then
             'Cancel the Closing event
             e.Cancel = True
-            Me.Hide()
             ShowInTaskbar = False
+            Me.Hide()
         Else
             If mini.Visible Then
                 'Cancel the Closing event
                 e.Cancel = True
-                Me.Hide()
                 ShowInTaskbar = False
+                Me.Hide()
             Else
                 ' A callsign in the entry box counts as an unsaved QSO, and declining the prompt
                 ' cancels the exit.

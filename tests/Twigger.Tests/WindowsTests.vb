@@ -263,14 +263,22 @@ Public Class WindowsTests
         Dim closing As New FormClosingEventArgs(CloseReason.UserClosing, False)
         Assert.Equal("QSO not saved. Do you want to exit anyway?", Say(Sub() CallHandler(Forms.Form1, "Form1_FormClosing", closing)))
 
+        ' with HideOnClose, Exit hides the main window until the mini's main icon shows it at its place
         StartWith("Misc|HideOnClose=1", "Misc|HideInTaskbar=1", "Misc|HideMain=1")
         OnUi(Sub()
                  Dim main = Forms.Form1
                  main.clearQSOData()
-                 closing = New FormClosingEventArgs(CloseReason.UserClosing, False)
-                 CallHandler(main, "Form1_FormClosing", closing)
-                 Assert.True(closing.Cancel AndAlso Not main.Visible)
-                 main.Show()
+                 main.Location = New Point(123, 45)
+                 main.ToolStripMenuItemExit.PerformClick()
+                 ' Mono's own record of the X window tells whether it is on the screen
+                 Dim hwnd = GetType(Form).Assembly.GetType("System.Windows.Forms.Hwnd")
+                 Assert.False(hwnd.GetProperty("Visible").GetValue(hwnd.GetMethod("ObjectFromHandle").Invoke(Nothing, {main.Handle})) OrElse main.IsDisposed)
+                 Fire(Forms.mini.pbMain, "Click", EventArgs.Empty)
+                 Assert.True(main.Visible)
+                 Assert.Equal(New Point(123, 45), main.Location)
+                 main.ToolStripMenuItemSetup.PerformClick()
+                 Assert.True(Forms.settings.Visible)
+                 Forms.settings.Close()
                  CallHandler(main, "Form1_Shown", EventArgs.Empty)
                  Assert.False(main.Visible)
                  main.Show()
