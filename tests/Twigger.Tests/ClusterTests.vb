@@ -150,17 +150,6 @@ Public Class ClusterTests
     End Sub
 
     <Fact>
-    Public Sub SpotOfOwnCallShowsSpotterAndClickClears()
-        UseCluster(ClusterFixture.Port)
-        Assert.True(Green())
-        OnUi(Sub() Forms.Form1.LblSpotted.Text = "")
-        SpotAs("OE1XYZ", "DX DL9TST 14074.0 tnx")
-        Assert.True(WaitFor(Function() Forms.Form1.LblSpotted.Text = "You were spotted by OE1XYZ"))
-        OnUi(Sub() Click(Forms.Form1.LblSpotted))
-        OnUi(Sub() Assert.Equal("", Forms.Form1.LblSpotted.Text))
-    End Sub
-
-    <Fact>
     Public Sub SpotsFromMainMiniAndGridReachTheCluster()
         UseCluster(ClusterFixture.Port)
         Assert.True(Green())
@@ -209,7 +198,7 @@ Public Class ClusterTests
     End Sub
 
     <Fact>
-    Public Sub OnlySpotsOfOwnCallShowTheNotice()
+    Public Sub OnlySpotsOfOwnCallShowTheNoticeAndClickClears()
         UseCluster(ClusterFixture.Port)
         Assert.True(Green())
         OnUi(Sub() Forms.Form1.LblSpotted.Text = "")
@@ -219,6 +208,8 @@ Public Class ClusterTests
         Assert.False(WaitFor(Function() Forms.Form1.LblSpotted.Text <> "", 2))
         SpotAs("OE3BBB", "DX DL9TST 3573.0 own call spotted")
         Assert.True(WaitFor(Function() Forms.Form1.LblSpotted.Text = "You were spotted by OE3BBB"))
+        OnUi(Sub() Click(Forms.Form1.LblSpotted))
+        OnUi(Sub() Assert.Equal("", Forms.Form1.LblSpotted.Text))
     End Sub
 
     <Fact>
