@@ -16,7 +16,7 @@ Public Class Encryptor
 
         Try
             Dim strEntrpy As Byte() = System.Text.Encoding.ASCII.[GetBytes](strEntropy)
-            Return Convert.ToBase64String(ProtectedData.Protect(System.Text.Encoding.ASCII.[GetBytes](strText.ToCharArray()), strEntrpy, DataProtectionScope.CurrentUser))
+            Return Convert.ToBase64String(ProtectedData.Protect(System.Text.Encoding.UTF8.[GetBytes](strText.ToCharArray()), strEntrpy, DataProtectionScope.CurrentUser))
         Catch e As Exception
             ' Errors come back as text starting with "EXCEPTION: " instead of being thrown, so
             ' callers must check that prefix.
@@ -37,7 +37,7 @@ Public Class Encryptor
         Try
             Dim strEntrpy As Byte() = System.Text.Encoding.ASCII.[GetBytes](strEntropy)
             Dim arrText As Byte() = ProtectedData.Unprotect(Convert.FromBase64String(strText), strEntrpy, DataProtectionScope.CurrentUser)
-            Return System.Text.Encoding.ASCII.GetString(arrText)
+            Return System.Text.Encoding.UTF8.GetString(arrText)
         Catch e As Exception
             Return "EXCEPTION: " & e.Message
 

@@ -495,13 +495,14 @@ Partial Public Class Form1
         ' Under Mono a change of ShowInTaskbar remakes the window: made before the hide, it stays hidden,
         ' and a Manual start position keeps its place.
         StartPosition = FormStartPosition.Manual
-        If HideOnClose Then
+        ' Only a user's close hides the window; a shutdown or an application exit closes it.
+        If HideOnClose And e.CloseReason = CloseReason.UserClosing Then
             'Cancel the Closing event
             e.Cancel = True
             ShowInTaskbar = False
             Me.Hide()
         Else
-            If mini.Visible Then
+            If mini.Visible And e.CloseReason = CloseReason.UserClosing Then
                 'Cancel the Closing event
                 e.Cancel = True
                 ShowInTaskbar = False

@@ -278,7 +278,7 @@ Partial Public Class Form1
         ' The name joins a hash of the program folder with the process name, so a copy started
         ' from another folder gets a different name and may run. The "Global\" prefix makes the
         ' name visible across all user sessions, not just this one.
-        Dim mutexName As String = "Global\" & appPath.GetHashCode().ToString() & "_" & Process.GetCurrentProcess().ProcessName
+        Dim mutexName As String = "Global\" & helper.GetMD5Hash(appPath) & "_" & Process.GetCurrentProcess().ProcessName
         Dim gotMutex As Boolean = False
         ' Passing True asks to own the mutex at once; gotMutex comes back False when another
         ' process already created it. The mutex must stay alive for the whole run, or a second

@@ -16,8 +16,9 @@ Partial Public Class Form1
         Logger.WriteDebug("Form1: Timer2.Tick() connect timer init", 0)
         timer2seconds += 1
         ' Each check runs on every second tick, and the counter resets only after any reconnect
-        ' has been awaited; ticks that arrive during that await still run this handler.
-        If timer2seconds >= 2 Then
+        ' has been awaited; ticks that arrive while its socket is still connecting skip the check,
+        ' so no second reconnect starts.
+        If timer2seconds >= 2 And TCI.getWSState() <> Net.WebSockets.WebSocketState.Connecting Then
             Logger.WriteDebug("Form1: Timer2.Tick() connect timer > 2 ticks", 0)
             ' Check the status of the connection
             Logger.WriteDebug("Form1: Timer2.Tick() connect timer send isalive?", 0)
@@ -181,16 +182,21 @@ Partial Public Class Form1
 
     ' Main1 UDP Listener
     Private Async Function udpListener() As Task
+        Dim client = RUDPClient
 
         Try
-            ' The loop ends only when receiving or parsing throws, and the empty Catch then stops
-            ' the listener without logging.
+            ' A receive or parse error is logged and the loop goes on; it ends when its client has
+            ' been closed.
             While True
-                Dim receivedResults = Await RUDPClient.ReceiveAsync()
-                ' ASCII decoding turns bytes above 127 into '?'.
-                Dim receivedString As String = System.Text.Encoding.ASCII.GetString(receivedResults.Buffer)
-                Logger.WriteDebug("Main1: udplistener received data", 0)
-                udplisten.ParseReceivedUDPAdif(receivedString)
+                Try
+                    Dim receivedResults = Await client.ReceiveAsync()
+                    ' ASCII decoding turns bytes above 127 into '?'.
+                    Dim receivedString As String = System.Text.Encoding.ASCII.GetString(receivedResults.Buffer)
+                    Logger.WriteDebug("Main1: udplistener received data", 0)
+                    udplisten.ParseReceivedUDPAdif(receivedString)
+                Catch ex As Exception When client.Client IsNot Nothing
+                    Logger.WriteDebug("Main1: udplistener error: " & ex.Message, 2)
+                End Try
             End While
         Catch
         End Try

@@ -222,7 +222,7 @@ Partial Class Form1
         '
         'ListenerWatchDog
         '
-        Me.ListenerWatchDog.Interval = pageSize
+        Me.ListenerWatchDog.Interval = 500
         '
         'Timer2
         '

@@ -120,6 +120,9 @@ Public Class Import
                 Exit Sub
             End If
 
+            ' While the import runs, no file can be added and no second import started.
+            BtnImport.Enabled = False
+            btnBrowseAdifFile.Enabled = False
             rtImportInfo.Clear()
             ' Resets the red failure colour left by an earlier run.
             rtImportInfo.BackColor = Color.Black
@@ -178,6 +181,9 @@ Public Class Import
             rtImportInfo.BackColor = Color.Red
             AppendImportLog(String.Format("Error: {0}", ex.Message), Color.White)
             Logger.WriteDebug(String.Format("BtnImport_Click() error: {0}", ex.Message), 2)
+        Finally
+            BtnImport.Enabled = True
+            btnBrowseAdifFile.Enabled = True
         End Try
     End Sub
 

@@ -222,8 +222,10 @@ Public Class SQLiteLogger
         ' Pure yyyyMMdd string?
         If s.Length = 8 AndAlso IsNumeric(s) Then
             ' An 8-digit value is read strictly as yyyyMMdd, e.g. "20240315" becomes 15 March
-            ' 2024.
-            Return DateTime.ParseExact(s, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
+            ' 2024; one that is no calendar date, such as "20240230", gives no date.
+            Dim day As Date
+            If DateTime.TryParseExact(s, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, day) Then Return day
+            Return Nothing
         End If
 
         ' Try parsing as regular date/time

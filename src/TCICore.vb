@@ -10,6 +10,7 @@ Public Class TCICore
     Public listenerRunning As Boolean
     Dim WithEvents fadeTimer As New System.Windows.Forms.Timer
     Private ws As New ClientWebSocket
+    Private lastSend As Task = Task.CompletedTask
     Dim fadeStep As Integer = 5
     Dim greenColor As Color = Color.Lime
     Dim darkGreyColor As Color = Color.DimGray
@@ -48,8 +49,9 @@ Public Class TCICore
             sendTci = True
             Dim encoded() As Byte = Encoding.UTF8.GetBytes(txt)
             ' The send is not awaited, so True means only that a send was started on an open
-            ' socket. ClientWebSocket allows one outstanding send at a time.
-            ws.SendAsync(New ArraySegment(Of Byte)(encoded), WebSocketMessageType.Text, True, CancellationToken.None)
+            ' socket. ClientWebSocket allows one outstanding send at a time, so each send waits for
+            ' the one before it.
+            lastSend = lastSend.ContinueWith(Function(t) ws.SendAsync(New ArraySegment(Of Byte)(encoded), WebSocketMessageType.Text, True, CancellationToken.None)).Unwrap()
             sendTci = True
             Form1.writeConnStatus("running", "connected", "TCI")
             Form1.commStateTCI = True
@@ -115,11 +117,11 @@ Public Class TCICore
         Logger.WriteDebug("TCICore: connect() ip=" & ip & " port=" & port)
         Dim hoststr As String = "ws://" & ip & ":" & port
         Logger.WriteDebug("TCICore: connect() hoststr=" & hoststr)
-        ' An ip or port that does not form a valid URI throws here, outside the Try.
-        Dim uri As Uri = New Uri(hoststr)
-        Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls11 Or Net.SecurityProtocolType.Tls12
-        Logger.WriteDebug("TCICore: connect() awaiting connectAsync")
         Try
+            ' An ip or port that does not form a valid URI throws here and is shown as a failed connect.
+            Dim uri As Uri = New Uri(hoststr)
+            Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls11 Or Net.SecurityProtocolType.Tls12
+            Logger.WriteDebug("TCICore: connect() awaiting connectAsync")
             ' Failures are only shown, not rethrown. Callers decide success by checking ws.State
             ' afterwards.
             Await ws.ConnectAsync(uri, CancellationToken.None)

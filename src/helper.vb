@@ -387,7 +387,7 @@ Module helper
         ' MissingMemberException.
         Dim mycall As String = CStr(logDataNew.Callsign)
         Dim timestamp As String = CStr(logDataNew.XMLTimestamp)
-        Dim mycallXML As String = mycall
+        Dim mycallXML As String = Form1.myCallsign
         Dim rxfreq As String = CStr(logDataNew.RXFreqXML)
         Dim txfreq As String = CStr(logDataNew.TXFreqXML)
         Dim mode As String = CStr(logDataNew.Mode)

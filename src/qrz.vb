@@ -30,8 +30,11 @@ Module qrz
                 If response.StatusCode = HttpStatusCode.OK Then
                     Logger.WriteDebug("getQRZData - response status is OK", 0)
                     Dim receiveStream As Stream = response.GetResponseStream()
-                    Dim readStream As StreamReader = New StreamReader(receiveStream)
-                    Dim xmlResponse As String = readStream.ReadToEnd
+                    Dim xmlResponse As String
+                    ' Closing the reader closes the response stream and frees the connection.
+                    Using readStream As StreamReader = New StreamReader(receiveStream)
+                        xmlResponse = readStream.ReadToEnd
+                    End Using
                     Dim doc As New System.Xml.XmlDocument
                     ' With no resolver, external entities and DTDs in the response are not
                     ' fetched.
@@ -52,12 +55,14 @@ Module qrz
                         Next
                     Next
                     Dim node As XmlNode = doc.SelectSingleNode("/*[local-name()='QRZDatabase']/*[local-name()='Callsign']/*[local-name()='call']")
-                    ' The result is cached only after the whole response has been parsed.
-                    QRZCache(callsign) = qrzDataDic
+                    ' The result is cached only after the whole response has been parsed, and
+                    ' only when the service reported no error.
+                    If Not qrzDataDic.ContainsKey("error") Then QRZCache(callsign) = qrzDataDic
                     Form1.writeConnStatus("running", "", "QRZ")
                     Return qrzDataDic
                 Else
                     Logger.WriteDebug("getQRZData - response status is NOT OK - return nothing", 0)
+                    response.Close()
                     Throw New Exception("Could not retrieve document from the URL, response code: " & response.StatusCode)
                 End If
             Catch ex As Exception

@@ -121,7 +121,8 @@ Public Class TelnetCluster
                 Logger.WriteDebug("TelnetCluster: TelnetConnectAsync() TCPClient connected", 1)
                 ThisStream = TelnetClient.GetStream()
 
-                ' ReadAsync gets no token, so cancellation is seen only after a read returns.
+                ' When the token runs out, WaitForStringAsync closes the connection, which ends a
+                ' read that is still waiting.
                 Await WaitForStringAsync(cts.Token, "login:")
 
                 SendData(mycall, True)
@@ -210,10 +211,13 @@ Public Class TelnetCluster
     Private Async Function WaitForStringAsync(ByVal ct As CancellationToken, targetString As String) As Task
         Dim buffer(4095) As Byte
         Dim returnString As String = ""
+        Dim client As TcpClient = TelnetClient
+        Dim closeOnCancel As CancellationTokenRegistration = ct.Register(Sub() client.Close())
         Do While Not returnString.Contains(targetString) And Not ct.IsCancellationRequested
             Dim readed As Integer = Await ThisStream.ReadAsync(buffer, 0, buffer.Length)
             returnString = returnString & Encoding.ASCII.GetString(buffer, 0, readed)
         Loop
+        closeOnCancel.Dispose()
         ' connected is set only once "Hello" arrives, whatever target was awaited; if time runs
         ' out first, Start logs the login error.
         If returnString.Contains("Hello") Then

@@ -114,11 +114,15 @@ Public Class ClusterTests
     <Fact>
     Public Sub ConnectsRetriesUntilClusterIsUpAndReconnectsAfterDrop()
         Dim own As New ClusterProcess("7484")
+        Dim silent As New System.Net.Sockets.TcpListener(Net.IPAddress.Loopback, 7484)
         Try
-            ' Nobody listens yet: red, and TimerReconnectTelnet retries until the cluster is up.
+            ' A cluster that takes the connection but never sends "login:": after the 6 s login wait
+            ' red, and TimerReconnectTelnet retries until the cluster is up.
+            silent.Start()
             UseCluster("7484")
             Assert.True(WaitFor(Function() Forms.Form1.lblTelnetInfo.Text = "Error connection to Telnet-Cluster 127.0.0.1:7484" AndAlso
                                     Forms.Form1.lblTelnetInfo.ForeColor = Drawing.Color.OrangeRed AndAlso Forms.Form1.TimerReconnectTelnet.Enabled))
+            silent.Stop()
             own.Start()
             Assert.True(Green())
             Assert.True(own.Has("< DL9TST"))
@@ -145,6 +149,7 @@ Public Class ClusterTests
             Assert.True(Green())
             Assert.True(own.Has("< DL9TST"))
         Finally
+            silent.Stop()
             own.Kill()
         End Try
     End Sub

@@ -382,9 +382,13 @@ Public Class LoggingTests
                  importForm.Show()
                  importForm.PreloadAdifFiles({file1, file2})
                  importForm.BtnImport.PerformClick()
+                 importForm.BtnImport.PerformClick() ' while the import runs, a second one starts not
+                 Assert.False(importForm.btnBrowseAdifFile.Enabled)
              End Sub)
-        Assert.True(WaitFor(Function() importForm.rtImportInfo.Text.Contains("Total: Imported=4, Skipped=2, Errors=0")))
+        Assert.True(WaitFor(Function() importForm.rtImportInfo.Text.Contains("Total: Imported=4, Skipped=2, Errors=0") AndAlso
+                                importForm.BtnImport.Enabled AndAlso importForm.btnBrowseAdifFile.Enabled))
         Dim summary = OnUi(Function() importForm.rtImportInfo.Text)
+        Assert.Single(summary.Split({vbLf}, StringSplitOptions.None), Function(l) l.StartsWith("Finished second.adi"))
         Assert.Contains("duplicate K1AAA 20240315 093000", summary)
         Assert.Contains("foreign QSO W2OTH/N0CLL", summary)
         Assert.True(WaitFor(Function() Forms.Form1.DataGridViewLog.Rows.Count = 5))
@@ -406,10 +410,14 @@ Public Class LoggingTests
             "<CALL:5>K1AAA <QSO_DATE:8>20240315 <TIME_ON:4>0930 <FREQ:6>14.074 <EOR>" &
             "<QSO_DATE:8>20240315 <TIME_ON:4>0931 <EOR>" &
             "<CALL:5>K2BBB <TIME_ON:4>0932 <EOR>" &
-            "<CALL:5>K3CCC <QSO_DATE:8>20240315 <FREQ:6>14,074 <STATION_CALLSIGN:6>DL9TST <DXCC:3>291 <COUNTRY:13>United States <EOR>")
+            "<CALL:5>K3CCC <QSO_DATE:8>20240315 <FREQ:6>14,074 <STATION_CALLSIGN:6>DL9TST <DXCC:3>291 <COUNTRY:13>United States <EOR>" &
+            "<CALL:5>K4BAD <QSO_DATE:8>20241301 <TIME_ON:4>0933 <EOR>")
         Dim lines As New List(Of String)
         Dim result = logger.ImportSingleAdiFileAsync(file1, False, Sub(m, c) lines.Add(m)).Result
-        Assert.Equal((2, 3, 0), (result.Imported, result.Skipped, result.Errors))
+        Assert.Equal((3, 3, 0), (result.Imported, result.Skipped, result.Errors))
+        ' a date that is no calendar date loads as none, and the rows after it still load
+        Assert.Equal({"K4BAD", "K1AAA", "K3CCC"}, logger.LoadAllQSOs_List(0).Select(Function(q) q.Callsign))
+        Assert.Null(logger.LoadAllQSOs_List(0)(0).QSO_DATE)
         Assert.Contains(lines, Function(l) l.Contains("duplicate K1AAA 20240315 0930"))
         Assert.Contains(lines, Function(l) l.Contains("missing CALL/DATE in entry #3"))
         Assert.Contains(lines, Function(l) l.Contains("missing CALL/DATE in entry #4"))
@@ -419,7 +427,7 @@ Public Class LoggingTests
         Assert.Equal("ADIF", k3.CountrySource)
         ' the same file again: all records known by their hash; the file stays (no migration)
         result = logger.ImportSingleAdiFileAsync(file1, False).Result
-        Assert.Equal((0, 5, 0), (result.Imported, result.Skipped, result.Errors))
+        Assert.Equal((0, 6, 0), (result.Imported, result.Skipped, result.Errors))
         Assert.True(File.Exists(file1))
         Assert.Equal(1, logger.ImportSingleAdiFileAsync(file1 & ".missing", False).Result.Errors)
     End Sub

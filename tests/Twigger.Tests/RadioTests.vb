@@ -3,10 +3,10 @@ Public Class RadioTests
     Private Const TciPort As String = "50031"
     Private ReadOnly RigState As String = Path.Combine(Dir, "OmniRig.state")
 
-    ' Writes the INI for one radio connection and applies it as Setup's save does.
+    ' Writes the INI for one radio connection (entries replace the base's) and applies it as Setup's save does.
     Private Sub UseRadio(ParamArray entries As String())
         WriteIni({"General|Callsign=DL9TST", "General|IsDataMigrated=1", "TCI|IP=127.0.0.1", "TCI|Port=" & TciPort,
-                  "UDP|IP=127.0.0.1", "UDP|Port=12060", "Misc|Debug=0"}.Concat(entries).ToArray())
+                  "UDP|IP=127.0.0.1", "UDP|Port=12060", "Misc|Debug=0"}.Where(Function(b) Not entries.Any(Function(e) e.Split("="c)(0) = b.Split("="c)(0))).Concat(entries).ToArray())
         OnUi(Sub()
                  Forms.Form1.Show()
                  Forms.Form1.restartTCI = True
@@ -36,6 +36,7 @@ Public Class RadioTests
     <Fact>
     Public Sub TciShowsRadioFollowsChangesAndReconnects()
         Dim sdr = StartStandIn("TciServer.exe", TciPort)
+        Dim silent As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, CInt(TciPort))
         Try
             UseRadio("General|RadioConn=TCI")
             Assert.True(Shows("SunSDR2PRO: connected (TCI)", "14,074.000", "14,074.000", "USB"))
@@ -63,8 +64,25 @@ Public Class RadioTests
             sdr = StartStandIn("TciServer.exe", TciPort)
             Assert.True(WaitFor(Function() Forms.Form1.LblRadioStatus.Text = "SunSDR2PRO: connected (TCI)" AndAlso
                                     Forms.Form1.LblRadioStatus.ForeColor = Drawing.Color.LimeGreen, 20))
+            sdr.Kill()
+            sdr.WaitForExit()
+
+            ' 70000 is no port: the link shows as lost and the reconnect timer runs
+            UseRadio("General|RadioConn=TCI", "TCI|Port=70000")
+            Assert.True(WaitFor(Function() Forms.Form1.LblRadioStatus.ForeColor = Drawing.Color.OrangeRed AndAlso Forms.Form1.Timer2.Enabled))
+            ' a TCI server that takes the connection and never answers: no second reconnect starts while one waits
+            silent.Start()
+            OnUi(Sub() Forms.Form1.TCIPort = TciPort)
+            Threading.Thread.Sleep(7000)
+            Dim taken = 0
+            While silent.Pending()
+                silent.AcceptTcpClient().Close()
+                taken += 1
+            End While
+            Assert.Equal(1, taken)
         Finally
             If Not sdr.HasExited Then sdr.Kill()
+            silent.Stop()
             OnUi(Sub()
                      Forms.Form1.restartTCI = True
                      Forms.Form1.stopAllConnections()

@@ -89,7 +89,7 @@ Public Class UdpTests
                      Forms.Form1.WriteAdifFileDaily()
                  End Sub)
             Dim xml = Receive(peer)
-            For Each part In {"<contactinfo>", "<app>Twigger</app>", "<timestamp>2024-05-06 07:08:09</timestamp>", "<rxfreq>1407550</rxfreq>",
+            For Each part In {"<contactinfo>", "<app>Twigger</app>", "<mycall>DL9TST</mycall>", "<timestamp>2024-05-06 07:08:09</timestamp>", "<rxfreq>1407550</rxfreq>",
                               "<txfreq>1407400</txfreq>", "<mode>FT8</mode>", "<call>OH2UDP</call>", "<snt>-10</snt>", "<rcv>-12</rcv>"}
                 Assert.Contains(part, xml)
             Next

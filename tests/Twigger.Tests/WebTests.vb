@@ -210,13 +210,13 @@ Public Class WebTests
                  s.Show()
                  s.cbQRZenabled.Checked = True : s.tbQRZUser.Text = "DL9TST" : s.tbQRZPassword.Text = "qrzpass"
                  s.cbQRZUpload.Checked = True : s.tbQRZAPIKey.Text = "A1B2-C3D4-E5F6-7890"
-                 s.cbClublogEnabled.Checked = True : s.tbClublogEmail.Text = "dl9tst@example.org" : s.tbClublogPassword.Text = "clubpass"
+                 s.cbClublogEnabled.Checked = True : s.tbClublogEmail.Text = "dl9tst@example.org" : s.tbClublogPassword.Text = "clubpäss" ' kept as typed, not ASCII only
                  s.btnSave.PerformClick()
              End Sub)
         Assert.DoesNotContain("qrzpass", File.ReadAllText(IniFile))
         OnUi(Sub()
                  Dim f = Forms.Form1
-                 Assert.Equal({"qrzpass", "A1B2-C3D4-E5F6-7890", "clubpass"}, {f.qrzpwdecrypted, f.qrzapikey, f.clublogpassword})
+                 Assert.Equal({"qrzpass", "A1B2-C3D4-E5F6-7890", "clubpäss"}, {f.qrzpwdecrypted, f.qrzapikey, f.clublogpassword})
              End Sub)
     End Sub
 End Class

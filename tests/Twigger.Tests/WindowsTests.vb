@@ -268,6 +268,9 @@ Public Class WindowsTests
         OnUi(Sub()
                  Dim main = Forms.Form1
                  main.clearQSOData()
+                 Dim shutdown As New FormClosingEventArgs(CloseReason.WindowsShutDown, False)
+                 CallHandler(main, "Form1_FormClosing", shutdown)
+                 Assert.False(shutdown.Cancel) ' a shutdown is not held back
                  main.Location = New Point(123, 45)
                  main.ToolStripMenuItemExit.PerformClick()
                  ' Mono's own record of the X window tells whether it is on the screen
