@@ -166,7 +166,7 @@ Partial Public Class Form1
                     txtWriter.WriteLine("<ADIF_VER:5>3.0.4")
                     ' The header declares GUID as a user-defined field, matching the GUID tag
                     ' written in each record.
-                    txtWriter.WriteLine("<USERDEF1:4:N>GUID")
+                    txtWriter.WriteLine("<USERDEF1:4:S>GUID")
                     txtWriter.WriteLine("<EOH>")
                 End If
 
@@ -303,6 +303,8 @@ Partial Public Class Form1
 
         'non blocking Write to SQLite
         dbLogger.WriteQSOToSQLiteNonBlocking(logDataNew)
+        ' The uploads take this QSO, even when the next one is saved before they start.
+        Dim savedQso As LogData = logDataNew
 
         ' QSO upload to QRZ.com
         If (qrzupload) Then
@@ -310,7 +312,7 @@ Partial Public Class Form1
             ' otherwise they would go unobserved.
             Task.Run(Sub()
                          Try
-                             UploadQSOToQRZ(logDataNew, qrzapikey, myCallsign)
+                             UploadQSOToQRZ(savedQso, qrzapikey, myCallsign)
                          Catch ex As Exception
                              Logger.WriteDebug("Form1: Task.Run UploadQSOToQRZ() exception=" + ex.Message, 2)
                          End Try
@@ -321,7 +323,7 @@ Partial Public Class Form1
         If (clublogupload) Then
             Task.Run(Sub()
                          Try
-                             UploadQSOToClublog(logDataNew, clublogemail, clublogpassword, myCallsign)
+                             UploadQSOToClublog(savedQso, clublogemail, clublogpassword, myCallsign)
                          Catch ex As Exception
                              Logger.WriteDebug("Form1: Task.Run UploadQSOToClublog() exception=" + ex.Message, 2)
                          End Try

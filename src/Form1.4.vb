@@ -180,7 +180,8 @@ Partial Public Class Form1
             If e.Button = MouseButtons.Right AndAlso e.RowIndex >= 0 Then
                 DataGridViewLog.ClearSelection()
                 DataGridViewLog.Rows(e.RowIndex).Selected = True
-                DataGridViewLog.CurrentCell = DataGridViewLog.Rows(e.RowIndex).Cells(e.ColumnIndex)
+                ' On the row header (column -1) the first shown column takes the current cell.
+                DataGridViewLog.CurrentCell = DataGridViewLog.Rows(e.RowIndex).Cells(If(e.ColumnIndex >= 0, e.ColumnIndex, DataGridViewLog.FirstDisplayedScrollingColumnIndex))
                 Dim cellRect As Rectangle = DataGridViewLog.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, False)
                 Dim pt As Point = DataGridViewLog.PointToScreen(New Point(cellRect.X + e.X, cellRect.Y + e.Y))
                 ContextMenuStripGridRow.Show(pt)
@@ -355,7 +356,7 @@ Partial Public Class Form1
             writer.WriteLine("<ADIF_VER:5>3.0.4")
             ' Declares the GUID field that each record carries, so the GUID survives a round trip
             ' through the file.
-            writer.WriteLine("<USERDEF1:4:N>GUID")
+            writer.WriteLine("<USERDEF1:4:S>GUID")
             writer.WriteLine("<EOH>")
 
 
@@ -712,7 +713,7 @@ Partial Public Class Form1
             End If
             If lastname = "" Then
             Else
-                qrzname = qrzname & " " & lastname
+                qrzname = (qrzname & " " & lastname).Trim()
             End If
 
             tbName.Text = qrzname

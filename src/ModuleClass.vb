@@ -48,11 +48,12 @@ Public Class RotatedLabel
         g.TranslateTransform(Me.Width / 2, Me.Height / 2)
         g.RotateTransform(Me.RotationAngle)
 
-        Dim format As New StringFormat()
-        format.Alignment = StringAlignment.Center
-        format.LineAlignment = StringAlignment.Center
+        Using format As New StringFormat(), brush As New SolidBrush(Me.ForeColor)
+            format.Alignment = StringAlignment.Center
+            format.LineAlignment = StringAlignment.Center
 
-        g.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ForeColor), 0, 0, format)
+            g.DrawString(Me.Text, Me.Font, brush, 0, 0, format)
+        End Using
         ' Restores the identity transform so later drawing on this Graphics is not rotated.
         g.ResetTransform()
     End Sub

@@ -61,7 +61,8 @@ Module QrzLookup
             ' next time.
             If myGetDicValue(result, "error") = "" Then
                 SyncLock QRZCache
-                    QRZCache(lookupCall) = result
+                    ' A copy is cached, so the caller can change the result without altering it.
+                    QRZCache(lookupCall) = New Dictionary(Of String, String)(result, StringComparer.OrdinalIgnoreCase)
                 End SyncLock
                 Form1.writeConnStatus("running", "", "QRZ")
             Else

@@ -134,6 +134,7 @@ Public Class TCICore
         Logger.WriteDebug("TCICore: reConnect() ip=" & ip & " port=" & port)
         ' A ClientWebSocket can connect only once, so an aborted or closed socket has to be
         ' replaced before reconnecting.
+        ws.Dispose()
         ws = New ClientWebSocket()
         Logger.WriteDebug("TCICore: reConnect() calling connect()")
         Await Connect(ip, port)
@@ -238,11 +239,12 @@ Public Class TCICore
                 ' it, so reConnect can start a new listener.
                 listenerRunning = True
                 ' The buffer holds 1024 bytes. A longer message arrives over several passes of the
-                ' inner loop, and each fragment goes to parseTCI on its own.
+                ' inner loop, and its parts are joined before it goes to parseTCI.
                 recBuffer = New ArraySegment(Of Byte)(New Byte(1023) {})
+                Dim message As New List(Of Byte)
                 Do
-                    ' The same array is reused on every receive, so the text has to be decoded
-                    ' before the next ReceiveAsync overwrites it.
+                    ' The same array is reused on every receive, so its bytes have to be copied
+                    ' out before the next ReceiveAsync overwrites them.
                     Dim rec = Await ws.ReceiveAsync(New ArraySegment(Of Byte)(recBuffer.Array), CancellationToken.None)
                     If rec.MessageType = WebSocketMessageType.Close Then
                         Logger.WriteDebug("TCICore: startListen() websocket closed!", 2)
@@ -261,7 +263,9 @@ Public Class TCICore
                             Logger.WriteDebug("TCICore: startListen() websocket open. stop connect timer")
                             Form1.Timer2.Stop()
                         End If
-                        Dim tmp As String = Encoding.UTF8.GetString(recBuffer.Array, 0, rec.Count)
+                        message.AddRange(recBuffer.Array.Take(rec.Count))
+                        If Not rec.EndOfMessage Then Continue Do
+                        Dim tmp As String = Encoding.UTF8.GetString(message.ToArray())
                         Logger.WriteDebug("TCICore: startListen() received from TCI=" & tmp)
                         parseTCI(tmp)
                         tmp = ""

@@ -189,7 +189,7 @@ Module helper
                 If Integer.TryParse(strVal, val) = False Then Return False
 
                 'Check if part has correct range
-                If CDbl(strVal) > 255 Then Return False
+                If CDbl(strVal) > 255 Or val < 0 Then Return False
             Next
 
             'All are ok..
@@ -205,6 +205,8 @@ Module helper
             Dim porti As Double = 0
 
             If Double.TryParse(porway, porti) = False Then Return False
+            ' A port is a whole number from 1 to 65535.
+            If porti < 1 Or porti > 65535 Or porti <> Math.Floor(porti) Then Return False
 
 
             Return True
@@ -357,7 +359,7 @@ Module helper
             ElseIf freqDbl >= 5650000 And freqDbl <= 5925000 Then
                 Return "5CM"
             ElseIf freqDbl >= 10000000 And freqDbl <= 10500000 Then
-                Return "3 M"
+                Return "3CM"
             ElseIf freqDbl >= 24000000 And freqDbl <= 24250000 Then
                 Return "1.2CM"
             Else

@@ -178,8 +178,9 @@ Public Class TelnetCluster
 
                 If isConnected Then
                     Dim buffer(1) As Byte
-                    ' A zero-byte read confirms the peer closed the connection gracefully.
-                    Dim bytesRead As Integer = Await Task.Run(Function() ThisStream.Read(buffer, 0, 1))
+                    ' A zero-byte read confirms the peer closed the connection gracefully. The peek
+                    ' leaves any data that arrived meanwhile to the listener.
+                    Dim bytesRead As Integer = Await Task.Run(Function() TelnetClient.Client.Receive(buffer, 0, 1, SocketFlags.Peek))
                     If bytesRead = 0 Then
                         Logger.WriteDebug("MonitorConnectionAsync: Connection lost", 2)
                         StopTelnet()

@@ -31,9 +31,12 @@ Module udplisten
                         ' TIME_ON may carry only hours and minutes, so zero seconds are added:
                         ' "1432" becomes "143200". An empty TIME_ON gives midnight.
                         Dim timeStr As String = GetField("TIME_ON").PadRight(6, "0"c)
-                        ' A malformed date throws here. The outer Catch then skips every remaining
-                        ' record in the datagram.
-                        LogEntry.QSODateTime = DateTime.ParseExact(GetField("QSO_DATE") & timeStr, "yyyyMMddHHmmss", System.Globalization.CultureInfo.InvariantCulture)
+                        ' A malformed date skips this record with the error shown; the other
+                        ' records in the datagram are still read.
+                        If Not DateTime.TryParseExact(GetField("QSO_DATE") & timeStr, "yyyyMMddHHmmss", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, LogEntry.QSODateTime) Then
+                            Form1.ShowStatusMessage("Error parsing ADIF from UDP!", 2)
+                            Continue For
+                        End If
                     End If
                     Dim freqVal As Double
                     If Double.TryParse(GetField("FREQ"), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, freqVal) Then
