@@ -50,7 +50,7 @@ Public Class ClusterProcess
     End Function
 End Class
 
-''' <summary>Jobs 15 and 16: the DX cluster connection, "You were spotted by" and sending spots.</summary>
+''' <summary>The DX cluster connection, "You were spotted by" and sending spots.</summary>
 Public Class ClusterTests
     Implements IClassFixture(Of ClusterFixture)
     Private ReadOnly cluster As ClusterProcess

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 4: logging QSOs (main and mini window), the QSO clock, callsign help, signal reports, the
+''' Logging QSOs (main and mini window), the QSO clock, callsign help, signal reports, the
 ''' log grid, editing, deleting, importing and exporting QSOs. The radio is set the way the TCI path
 ''' does it (TCIinterface.parseTCI with the SDR program's messages).
 ''' </summary>

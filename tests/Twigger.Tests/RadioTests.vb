@@ -1,4 +1,4 @@
-''' <summary>Jobs 13 and 14: the radio through TCI (TCICore, TCIinterface) and through OmniRig (OmniR).</summary>
+''' <summary>The radio through TCI (TCICore, TCIinterface) and through OmniRig (OmniR).</summary>
 Public Class RadioTests
     Private Const TciPort As String = "50031"
     Private ReadOnly RigState As String = Path.Combine(Dir, "OmniRig.state")

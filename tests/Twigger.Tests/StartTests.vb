@@ -1,4 +1,4 @@
-''' <summary>Job 1: the start (Forms.Form1.Load with an INI, the SQLite log in the grid, the country data).</summary>
+''' <summary>The start (Forms.Form1.Load with an INI, the SQLite log in the grid, the country data).</summary>
 Public Class StartTests
     <Fact>
     Public Sub LoadReadsIniBindsLogAndLoadsCountries()

@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Text
 
-''' <summary>Jobs 20-22: QSOs received as ADIF over UDP, contact info sent as XML, the PST rotator.</summary>
+''' <summary>QSOs received as ADIF over UDP, contact info sent as XML, the PST rotator.</summary>
 Public Class UdpTests
     Private ReadOnly adifDir As String = Path.Combine(Dir, "udp-adif")
 

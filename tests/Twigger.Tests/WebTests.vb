@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 17-19 and 27: QRZ.com lookup, uploads to the QRZ.com logbook and Club Log, the update check,
+''' QRZ.com lookup, uploads to the QRZ.com logbook and Club Log, the update check,
 ''' against the web stand-in on 443 (a fresh copy of its data and received folders per test).
 ''' </summary>
 Public Class WebTests
