@@ -82,11 +82,11 @@ Public NotInheritable Class CountryService
         ' Only contacts dated today (compared with the UTC date) are resolved. Any other date
         ' gives an empty QsoCountry.
         If qsoDate.Date <> Date.UtcNow.Date Then Return New QsoCountry
-        Dim call1 = (If(callsign, "")).Trim.ToUpperInvariant
+        Dim normalizedCall = (If(callsign, "")).Trim.ToUpperInvariant
         ' QRZ data is used only with no error, a matching call, a nonzero DXCC and an entry in the
         ' catalog. Otherwise the CTY lookup runs.
         If qrzData IsNot Nothing AndAlso QrzLookup.myGetDicValue(qrzData, "error") = "" AndAlso
-           String.Equals(QrzLookup.myGetDicValue(qrzData, "call"), call1, StringComparison.OrdinalIgnoreCase) Then
+           String.Equals(QrzLookup.myGetDicValue(qrzData, "call"), normalizedCall, StringComparison.OrdinalIgnoreCase) Then
             Dim dxcc = QrzLookup.myGetDicValue(qrzData, "dxcc")
             If dxcc <> "0" AndAlso catalog.Value.ContainsKey(dxcc) Then
                 Return New QsoCountry With {.DXCC = dxcc, .Country = catalog.Value(dxcc)(0), .Source = "QRZ"}
@@ -99,7 +99,7 @@ Public NotInheritable Class CountryService
         SyncLock gate
             local = current
         End SyncLock
-        Return local.Resolve(call1)
+        Return local.Resolve(normalizedCall)
     End Function
 
     Public Shared Sub Enrich(ByVal qso As Form1.LogData, Optional ByVal qrzData As Dictionary(Of String, String) = Nothing)
@@ -107,10 +107,10 @@ Public NotInheritable Class CountryService
         ' leaves the record unchanged.
         If qso IsNot Nothing AndAlso qso.DXCC = "" AndAlso qso.COUNTRY = "" Then
             Try
-                Dim world = Resolve(qso.Callsign, qso.QSODateTime, qrzData)
-                qso.DXCC = world.DXCC
-                qso.COUNTRY = world.Country
-                qso.CountrySource = world.Source
+                Dim resolved = Resolve(qso.Callsign, qso.QSODateTime, qrzData)
+                qso.DXCC = resolved.DXCC
+                qso.COUNTRY = resolved.Country
+                qso.CountrySource = resolved.Source
             Catch ex As Exception
                 Logger.WriteDebug("CountryService: country lookup failed for " & qso.Callsign & ": " & ex.Message, 2)
             End Try
@@ -163,7 +163,7 @@ Public NotInheritable Class CountryService
         For Each entry In catalog.Value
             If entry.Value(1) <> "" Then byPrimary(entry.Value(1)) = New QsoCountry With {.DXCC = entry.Key, .Country = entry.Value(0), .Source = "CTY"}
         Next
-        Dim current As QsoCountry = Nothing
+        Dim entity As QsoCountry = Nothing
         Dim prefixCount As Integer = 0
         ' Header lines carry the entity name, five numeric columns, a two-letter code and the
         ' primary prefix, ending in a colon.
@@ -173,22 +173,22 @@ Public NotInheritable Class CountryService
             Dim match = headerPattern.Match(lineText)
             If match.Success Then
                 prefixCount += 1
-                Dim CtyC = match.Groups("prefix").Value.Trim
-                current = Nothing
-                ' A prefix starting with "*" or absent from the catalog sets current to Nothing,
+                Dim primaryPrefix = match.Groups("prefix").Value.Trim
+                entity = Nothing
+                ' A prefix starting with "*" or absent from the catalog sets entity to Nothing,
                 ' so that entry's alias lines are ignored.
-                If Not CtyC.StartsWith("*") AndAlso byPrimary.TryGetValue(CtyC, current) Then result.Prefixes(CtyC) = current
-            ElseIf current IsNot Nothing AndAlso lineText <> "" Then
+                If Not primaryPrefix.StartsWith("*") AndAlso byPrimary.TryGetValue(primaryPrefix, entity) Then result.Prefixes(primaryPrefix) = entity
+            ElseIf entity IsNot Nothing AndAlso lineText <> "" Then
                 For Each item In lineText.Split(","c)
                     ' "=" marks a full callsign. Text from the first bracket or "~" onward is
                     ' dropped, so "=K1ABC(5)" stores K1ABC.
                     Dim token = item.Trim.TrimEnd(";"c)
                     Dim exactMatch = token.StartsWith("=", StringComparison.Ordinal)
                     If exactMatch Then token = token.Substring(1)
-                    Dim metadata = token.IndexOfAny({"("c, "["c, "{"c, "<"c, "~"c})
-                    If metadata >= 0 Then token = token.Substring(0, metadata)
+                    Dim metadataStart = token.IndexOfAny({"("c, "["c, "{"c, "<"c, "~"c})
+                    If metadataStart >= 0 Then token = token.Substring(0, metadataStart)
                     If token <> "" Then
-                        If exactMatch Then result.Exact(token) = current Else result.Prefixes(token) = current
+                        If exactMatch Then result.Exact(token) = entity Else result.Prefixes(token) = entity
                     End If
                 Next
             End If

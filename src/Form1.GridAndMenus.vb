@@ -70,12 +70,12 @@ Partial Public Class Form1
                     If e.Value Is Nothing OrElse IsDBNull(e.Value) Then Exit Sub
 
                     Try
-                        Dim todouble As Double = 0
+                        Dim freqValue As Double = 0
 
                         Dim rawValue = e.Value
 
                         If TypeOf rawValue Is Double Then
-                            todouble = CDbl(rawValue)
+                            freqValue = CDbl(rawValue)
                         Else
                             ' Try parse with current culture
                             Dim svalue As String = rawValue.ToString().Trim()
@@ -84,20 +84,20 @@ Partial Public Class Form1
                             ' are accepted.
                             If Not Double.TryParse(svalue, System.Globalization.NumberStyles.Float,
                                                System.Globalization.CultureInfo.CurrentCulture,
-                                               todouble) Then
+                                               freqValue) Then
                                 ' Try parse with invariant culture as fallback
                                 Double.TryParse(svalue.Replace(",", "."), System.Globalization.NumberStyles.Float,
                                             System.Globalization.CultureInfo.InvariantCulture,
-                                            todouble)
+                                            freqValue)
                             End If
                         End If
 
-                        If todouble <> 0 Then
+                        If freqValue <> 0 Then
                             ' The stored frequency is in MHz and is shown here in kHz, so 14.074
                             ' displays as 14,074.000 under an en-US culture. A zero or unparsable
                             ' value is left unformatted.
-                            todouble *= 1000 ' Convert MHz to kHz
-                            e.Value = todouble.ToString("N3", System.Globalization.CultureInfo.CurrentCulture)
+                            freqValue *= 1000 ' Convert MHz to kHz
+                            e.Value = freqValue.ToString("N3", System.Globalization.CultureInfo.CurrentCulture)
                             e.FormattingApplied = True
                         End If
                     Catch ex As Exception
@@ -671,12 +671,12 @@ Partial Public Class Form1
             Dim qrzlocator As String = ""
 
             Dim qrzdata As Dictionary(Of String, String) = QrzLookup.GetQrzData(qrzcallsign)
-            Dim e As String = QrzLookup.myGetDicValue(qrzdata, "error")
+            Dim qrzError As String = QrzLookup.myGetDicValue(qrzdata, "error")
 
             ' Only an error text containing "incorrect" aborts the lookup. Any other error value
             ' falls through and fills the fields from whatever data came back.
-            If InStr(e, "incorrect") > 0 Then
-                Logger.WriteDebug("qrzQuery -Error connecting qrz.com: " & e, 2)
+            If InStr(qrzError, "incorrect") > 0 Then
+                Logger.WriteDebug("qrzQuery -Error connecting qrz.com: " & qrzError, 2)
                 ShowStatusMessage("Error qrz.com connection", 2)
                 writeConnStatus("error", "", "QRZ")
                 Exit Sub
@@ -684,7 +684,7 @@ Partial Public Class Form1
 
             Dim fname As String = QrzLookup.myGetDicValue(qrzdata, "fname")
             Dim lastname As String = QrzLookup.myGetDicValue(qrzdata, "name")
-            Dim addr1 As String = QrzLookup.myGetDicValue(qrzdata, "addr2")
+            Dim addr2 As String = QrzLookup.myGetDicValue(qrzdata, "addr2")
             Dim country As String = QrzLookup.myGetDicValue(qrzdata, "country")
 
             qrzlocator = QrzLookup.myGetDicValue(qrzdata, "grid")
@@ -720,9 +720,9 @@ Partial Public Class Form1
             mini.tbName.Text = qrzname
 
             ' The address is addr2 followed by ", country" when a country is present.
-            If addr1 = "" Then
+            If addr2 = "" Then
             Else
-                qrzaddr = addr1
+                qrzaddr = addr2
             End If
             If country = "" Then
             Else

@@ -46,10 +46,10 @@ Partial Public Class Form1
             Dim totalCount As Integer = Await Task.Run(Function() dbLogger.GetTotalQsoCount())
 
             ' Load data into memory
-            Dim fullList As List(Of QSOEntry) = Await Task.Run(Function() dbLogger.LoadAllQSOs_List(If(maxRows > 0, maxRows, pageSize)))
+            Dim firstPageList As List(Of QSOEntry) = Await Task.Run(Function() dbLogger.LoadAllQSOs_List(If(maxRows > 0, maxRows, pageSize)))
 
             ' Create a COPY of the list for the grid
-            Dim listForGrid = New List(Of QSOEntry)(fullList)
+            Dim listForGrid = New List(Of QSOEntry)(firstPageList)
 
             ' Bind to grid
             QsoList = New SortableBindingList(Of QSOEntry)(listForGrid)

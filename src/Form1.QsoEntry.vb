@@ -439,17 +439,17 @@ Partial Public Class Form1
                 Return
             End If
 
-            ' FREQ is multiplied by 1000 for the spot window. For example, "14074.5" becomes
-            ' "14074500.00". NumberStyles.Any with the invariant culture reads "," as a thousands
+            ' FREQ (MHz) is multiplied by 1000 for the spot window (kHz). For example, "14.0745"
+            ' becomes "14074.50". NumberStyles.Any with the invariant culture reads "," as a thousands
             ' separator, so "14,074" parses as 14074.
-            Dim freqHz As String = (freqVal * 1000).ToString("F2", Globalization.CultureInfo.InvariantCulture)
+            Dim freqKHz As String = (freqVal * 1000).ToString("F2", Globalization.CultureInfo.InvariantCulture)
 
             ' Show and fill the SENDSPOT window
             sendspot.Show()
             sendspot.tbCallsign.Text = selectedCall
-            sendspot.tbFreq.Text = freqHz
+            sendspot.tbFreq.Text = freqKHz
 
-            Logger.WriteDebug($"ToolStripMenuItemSendSpot_Click(): Spot prepared for {selectedCall} @ {freqHz} Hz", 4)
+            Logger.WriteDebug($"ToolStripMenuItemSendSpot_Click(): Spot prepared for {selectedCall} @ {freqKHz} kHz", 4)
 
         Catch ex As Exception
             Logger.WriteDebug($"ToolStripMenuItemSendSpot_Click() error: {ex.Message}", 2)
@@ -584,8 +584,6 @@ Partial Public Class Form1
         writeConnStatus("", "", "UDPReceive")
 
         Try
-            RUDPPort = RUDPPort
-            RUDPIP = RUDPIP
 
             ' Validate IP and port before continuing
             If Not IsIPAddressValid(RUDPIP.ToString) Or Not (isValidPort(RUDPPort)) Then
@@ -691,7 +689,7 @@ Partial Public Class Form1
 
 #Region "Get the Donate link"
 
-    Private Sub PictureBox2_Click(sender As Object, e As EventArgs) Handles pbDonate.Click
+    Private Sub pbDonate_Click(sender As Object, e As EventArgs) Handles pbDonate.Click
         Dim url As String = "https://www.paypal.com/donate/?business=YOUR_PAYPAL_BUSINESS_ID&no_recurring=0&item_name=Twigger&currency_code=EUR"
         Try
 

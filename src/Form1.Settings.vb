@@ -177,20 +177,20 @@ Partial Public Class Form1
     Sub readIni()
         Logger.WriteDebug("Form1: readIni() Start", 0)
 
-        Dim hidemini As String
+        Dim loadMiniTMP As String
         Dim hidemainTMP As String
         Dim udpactive As String
         Dim qrzEnabledTMP As String
         Dim qrzpw As String
         Dim qrzUploadTMP As String
-        Dim qrzUploadEncrypted As String
+        Dim qrzApiKeyEncrypted As String
         Dim clublogUploadTMP As String
         Dim clublogPWEncrypted As String
         Dim telnetEnabledTMP As String
         Dim pstEnabledTMP As String
         Dim RUDPEnabledTMP As String
 
-        Dim ontop, HideTray, HideToTray As String
+        Dim ontop, hideInTaskbarTMP, HideToTray As String
 
         Me.radioConn = helper.INI_ReadValueFromFile("General", "RadioConn", "", Me.inifile)
         ' An empty or missing RadioConn means TCI.
@@ -246,9 +246,9 @@ Partial Public Class Form1
             Me.udpactivated = False
         End If
 
-        HideTray = helper.INI_ReadValueFromFile("Misc", "HideInTaskbar", "", Me.inifile)
+        hideInTaskbarTMP = helper.INI_ReadValueFromFile("Misc", "HideInTaskbar", "", Me.inifile)
         HideToTray = helper.INI_ReadValueFromFile("Misc", "HideOnClose", "", Me.inifile)
-        hidemini = helper.INI_ReadValueFromFile("Misc", "LoadMini", "", Me.inifile)
+        loadMiniTMP = helper.INI_ReadValueFromFile("Misc", "LoadMini", "", Me.inifile)
 
         ''' Starts application minimized - so the opening form needs to be the mini form.
         hidemainTMP = helper.INI_ReadValueFromFile("Misc", "HideMain", "", Me.inifile)
@@ -261,7 +261,7 @@ Partial Public Class Form1
             Me.WindowState = FormWindowState.Normal
         End If
         ' mini is shown from inside readIni, so it must already be constructed.
-        If hidemini = "1" Then
+        If loadMiniTMP = "1" Then
             mini.Show()
         End If
 
@@ -276,7 +276,7 @@ Partial Public Class Form1
         tray.Text = Application.ProductName & " - " & myCallsign
 
         ' Remove the Program from the windows taskbar
-        If HideTray = "1" Then
+        If hideInTaskbarTMP = "1" Then
             Me.HideInTaskbar = True
         Else
             Me.HideInTaskbar = False
@@ -302,8 +302,8 @@ Partial Public Class Form1
             Me.ToolStripMenuItemOnTop.BackColor = Color.DimGray
         End If
 
-        Dim dbugi As String = helper.INI_ReadValueFromFile("Misc", "Debug", "", inifile)
-        If dbugi = "1" Then
+        Dim debugTMP As String = helper.INI_ReadValueFromFile("Misc", "Debug", "", inifile)
+        If debugTMP = "1" Then
             debugLog = True
             consoleout.Show()
             Logger.DebugEnabled = True
@@ -345,10 +345,10 @@ Partial Public Class Form1
         qrzUploadTMP = helper.INI_ReadValueFromFile("QRZ", "UploadEnabled", "", inifile)
         If qrzUploadTMP = "1" Then
             qrzupload = True
-            qrzUploadEncrypted = helper.INI_ReadValueFromFile("QRZ", "APIKey", "", inifile)
+            qrzApiKeyEncrypted = helper.INI_ReadValueFromFile("QRZ", "APIKey", "", inifile)
             ' The key is decrypted only when upload is enabled. Otherwise it is cleared, which
             ' UploadQSOToQRZ treats as no upload.
-            qrzapikey = Encryptor.Decrypt(qrzUploadEncrypted, "ENCRYPTION_KEY_PLACEHOLDER")
+            qrzapikey = Encryptor.Decrypt(qrzApiKeyEncrypted, "ENCRYPTION_KEY_PLACEHOLDER")
         Else
             qrzupload = False
             qrzapikey = ""
@@ -592,11 +592,11 @@ Partial Public Class Form1
             adifLogEntry.AppendFormat("<RST_SENT:{0}>{1} ", log.RSTSent.Length, log.RSTSent)
             adifLogEntry.AppendFormat("<RST_RCVD:{0}>{1} ", log.RSTRec.Length, log.RSTRec)
             ' With a decimal-comma locale the frequency text holds ",", while ADIF expects a dot.
-            Dim fs As String = log.TXFreqAdif.Replace(",", ".")
+            Dim freqText As String = log.TXFreqAdif.Replace(",", ".")
             ' ADIF fields are length-prefixed as <NAME:n>value, and n must equal the value's
             ' character count. For example, "14,074" becomes "14.074", so the tag is
             ' <FREQ:6>14.074.
-            adifLogEntry.AppendFormat("<FREQ:{0}>{1} ", fs.Length, fs)
+            adifLogEntry.AppendFormat("<FREQ:{0}>{1} ", freqText.Length, freqText)
             adifLogEntry.AppendFormat("<STATION_CALLSIGN:{0}>{1} ", callsign.Length, callsign)
             adifLogEntry.Append("<EOR>")
 

@@ -228,7 +228,7 @@ Public Class OmniR
         Dim delay As Threading.Tasks.Task
 
         Dim src = New Threading.CancellationTokenSource
-        Dim done = src.Token
+        Dim cancelToken = src.Token
 
         task = Threading.Tasks.Task.Run(Function()
                                             Try
@@ -236,9 +236,9 @@ Public Class OmniR
                                             Catch ex As Exception
                                                 Return Nothing
                                             End Try
-                                        End Function, done)
+                                        End Function, cancelToken)
 
-        delay = Threading.Tasks.Task.Delay(timeout, done)
+        delay = Threading.Tasks.Task.Delay(timeout, cancelToken)
 
         If Await Threading.Tasks.Task.WhenAny(task, delay) Is delay Then
             src.Cancel()

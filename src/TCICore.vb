@@ -16,7 +16,7 @@ Public Class TCICore
     Dim darkGreyColor As Color = Color.DimGray
     Dim fading As Boolean = False
     Private Const TimerInterval As Integer = 50
-    Private Const TotalDuration As Integer = 400 + 1
+    Private Const TotalDuration As Integer = FadeDuration + 1
     Private Const FadeDuration As Integer = 400
     Private counterTimer As Integer = 0
 
@@ -46,7 +46,6 @@ Public Class TCICore
         Logger.WriteDebug("TCICore: sendTCI() txt=" & txt)
         If ws.State = WebSocketState.Open Then
             Logger.WriteDebug("TCICore: sendTCI() websocket open")
-            sendTci = True
             Dim encoded() As Byte = Encoding.UTF8.GetBytes(txt)
             ' The send is not awaited, so True means only that a send was started on an open
             ' socket. ClientWebSocket allows one outstanding send at a time, so each send waits for
@@ -245,7 +244,7 @@ Public Class TCICore
                 Do
                     ' The same array is reused on every receive, so its bytes have to be copied
                     ' out before the next ReceiveAsync overwrites them.
-                    Dim rec = Await ws.ReceiveAsync(New ArraySegment(Of Byte)(recBuffer.Array), CancellationToken.None)
+                    Dim rec = Await ws.ReceiveAsync(recBuffer, CancellationToken.None)
                     If rec.MessageType = WebSocketMessageType.Close Then
                         Logger.WriteDebug("TCICore: startListen() websocket closed!", 2)
                         Form1.writeConnStatus("error", "NO CONNECTION! (try reconnect)", "TCI")
@@ -265,14 +264,10 @@ Public Class TCICore
                         End If
                         message.AddRange(recBuffer.Array.Take(rec.Count))
                         If Not rec.EndOfMessage Then Continue Do
-                        Dim tmp As String = Encoding.UTF8.GetString(message.ToArray())
-                        Logger.WriteDebug("TCICore: startListen() received from TCI=" & tmp)
-                        parseTCI(tmp)
-                        tmp = ""
-                        If rec.EndOfMessage Then
-                            Exit Do
-
-                        End If
+                        Dim receivedText As String = Encoding.UTF8.GetString(message.ToArray())
+                        Logger.WriteDebug("TCICore: startListen() received from TCI=" & receivedText)
+                        parseTCI(receivedText)
+                        Exit Do
                     End If
                 Loop
             Loop

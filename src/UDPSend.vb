@@ -56,16 +56,16 @@ Module UDPSend
     ''' the caller after the client is closed.
     ''' </summary>
     Public Sub SendAzimuth(azimuth As Integer)
-        Dim udpClient As New Net.Sockets.UdpClient()
+        Dim pstClient As New Net.Sockets.UdpClient()
         Try
             Dim remoteEP As New Net.IPEndPoint(Net.IPAddress.Parse(Form1.pstip), Form1.pstport)
             ' The azimuth is padded to three digits, so 45 is sent as "045".
             Dim payload As String = $"<PST><AZIMUTH>{azimuth:000}</AZIMUTH><TRACK>1</TRACK></PST>"
             Dim data() As Byte = System.Text.Encoding.ASCII.GetBytes(payload)
-            udpClient.Send(data, data.Length, remoteEP)
+            pstClient.Send(data, data.Length, remoteEP)
         Finally
-            udpClient.Close()
-            udpClient.Dispose()
+            pstClient.Close()
+            pstClient.Dispose()
         End Try
     End Sub
 

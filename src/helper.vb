@@ -108,8 +108,7 @@ Module helper
     End Function
 
     Public Sub checkRunningInstance()
-        Dim ThisProc As New Process()
-        Dim moi As Double = Process.GetCurrentProcess().Id
+        Dim ownProcessId As Double = Process.GetCurrentProcess().Id
         Dim procID As Double
         Dim procs() As Process = Process.GetProcesses()
         Dim thisfile As String = Application.ExecutablePath
@@ -137,9 +136,9 @@ Module helper
                             ' match and is not blocked.
                             file = Replace(match("CommandLine").ToString, """", "")
 
-                            If procID <> moi Then
+                            If procID <> ownProcessId Then
 
-                                Logger.WriteDebug("helper: checkRunningInstance() found ProcID=" & procID & " this ProcID=" & moi, 0)
+                                Logger.WriteDebug("helper: checkRunningInstance() found ProcID=" & procID & " this ProcID=" & ownProcessId, 0)
 
 
                                 If Trim(LCase(file)) = Trim(LCase(thisfile)) Then
@@ -189,7 +188,7 @@ Module helper
                 If Integer.TryParse(strVal, val) = False Then Return False
 
                 'Check if part has correct range
-                If CDbl(strVal) > 255 Or val < 0 Then Return False
+                If val > 255 Or val < 0 Then Return False
             Next
 
             'All are ok..
@@ -201,12 +200,12 @@ Module helper
 
     Public Function isValidPort(portStr) As Boolean
         Try
-            Dim porway As String = CStr(portStr)
-            Dim porti As Double = 0
+            Dim portText As String = CStr(portStr)
+            Dim portNumber As Double = 0
 
-            If Double.TryParse(porway, porti) = False Then Return False
+            If Double.TryParse(portText, portNumber) = False Then Return False
             ' A port is a whole number from 1 to 65535.
-            If porti < 1 Or porti > 65535 Or porti <> Math.Floor(porti) Then Return False
+            If portNumber < 1 Or portNumber > 65535 Or portNumber <> Math.Floor(portNumber) Then Return False
 
 
             Return True
@@ -387,13 +386,13 @@ Module helper
         Dim appName As String = Application.ProductName
         ' The members are resolved at run time. An object without them throws
         ' MissingMemberException.
-        Dim mycall As String = CStr(logDataNew.Callsign)
+        Dim callsign As String = CStr(logDataNew.Callsign)
         Dim timestamp As String = CStr(logDataNew.XMLTimestamp)
         Dim mycallXML As String = Form1.myCallsign
         Dim rxfreq As String = CStr(logDataNew.RXFreqXML)
         Dim txfreq As String = CStr(logDataNew.TXFreqXML)
         Dim mode As String = CStr(logDataNew.Mode)
-        Dim callXML As String = mycall
+        Dim callXML As String = callsign
         Dim snt As String = CStr(logDataNew.RSTSent)
         Dim rcv As String = CStr(logDataNew.RSTRec)
 
@@ -548,7 +547,7 @@ Module helper
     End Function
 
     Public Function GetDetailsByCallsign(callsign As String) As (Country As String, Continent As String, Latitude As Double, Longitude As Double)
-        Dim defaultValueTuple = ("Unknown", "Unknown", 0.0, 0.0)
+        Dim bestMatch = ("Unknown", "Unknown", 0.0, 0.0)
         Dim longestPrefixLength As Integer = 0
 
         ' Initialize must have run first. If countryData is Nothing, this throws.
@@ -560,13 +559,13 @@ Module helper
                 If prefix.StartsWith("=") AndAlso callsign = prefix.Substring(1) Then
                     Return (info.Country, info.Continent, info.Latitude, info.Longitude)
                 ElseIf callsign.StartsWith(prefix) AndAlso prefix.Length > longestPrefixLength Then
-                    defaultValueTuple = (info.Country, info.Continent, info.Latitude, info.Longitude)
+                    bestMatch = (info.Country, info.Continent, info.Latitude, info.Longitude)
                     longestPrefixLength = prefix.Length
                 End If
             Next
         Next
 
-        Return defaultValueTuple
+        Return bestMatch
     End Function
 
 End Module

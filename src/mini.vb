@@ -124,7 +124,7 @@ Public Class mini
         End If
     End Sub
 
-    Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles pbSave.Click
+    Private Sub pbSave_Click(sender As Object, e As EventArgs) Handles pbSave.Click
         Form1.saveQSO(Me)
     End Sub
 
@@ -164,7 +164,7 @@ Public Class mini
         End If
     End Sub
 
-    Private Sub PictureBox2_Click(sender As Object, e As EventArgs) Handles pbClose.Click
+    Private Sub pbClose_Click(sender As Object, e As EventArgs) Handles pbClose.Click
 
 
         If Form1.HideOnClose Then

@@ -40,11 +40,11 @@ Module qrz
                     ' fetched.
                     doc.XmlResolver = Nothing
                     doc.LoadXml(xmlResponse)
-                    Dim xmlnode1 As System.Xml.XmlNodeList = doc.DocumentElement.SelectNodes("/*") ' gets all child nodes
+                    Dim rootNodes As System.Xml.XmlNodeList = doc.DocumentElement.SelectNodes("/*") ' gets all child nodes
                     Dim itemValue As String
                     Dim qrzDataDic = New Dictionary(Of String, String)
                     qrzDataDic.Add("callsign", callsign)
-                    For Each rootnode As XmlNode In xmlnode1
+                    For Each rootnode As XmlNode In rootNodes
                         For Each childnode As XmlNode In rootnode.FirstChild
                             itemValue = childnode.InnerText
                             ' This removes every semicolon in the value, not only a trailing one.
@@ -54,7 +54,6 @@ Module qrz
                             qrzDataDic.Add(LCase(childnode.Name), itemValue)
                         Next
                     Next
-                    Dim node As XmlNode = doc.SelectSingleNode("/*[local-name()='QRZDatabase']/*[local-name()='Callsign']/*[local-name()='call']")
                     ' The result is cached only after the whole response has been parsed, and
                     ' only when the service reported no error.
                     If Not qrzDataDic.ContainsKey("error") Then QRZCache(callsign) = qrzDataDic

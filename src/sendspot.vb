@@ -131,7 +131,7 @@ Public Class sendspot
         Return output
     End Function
 
-    Private Sub ComboBox1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cbSpotCommentsTemplates.SelectedIndexChanged
+    Private Sub cbSpotCommentsTemplates_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cbSpotCommentsTemplates.SelectedIndexChanged
 
         tbComment.Text = CStr(cbSpotCommentsTemplates.SelectedItem)
         tbComment.Focus()

@@ -14,7 +14,7 @@ Public Class settings
     Dim oldTelnetHost As String
     Dim oldTelnetPort As String
     Dim oldTelnetUser As String
-    Dim oldRadionConn As String
+    Dim oldRadioConn As String
     ''' <summary>
     ''' After a save this holds "TCI" or "OmniRig". After a load it holds whatever the INI file
     ''' held, or "TCI" when that was empty.
@@ -55,7 +55,7 @@ Public Class settings
         End If
         ' restoreSavedValues has already turned an empty RadioConn into "TCI", so a missing entry
         ' counts as an old TCI connection.
-        oldRadionConn = radioConn
+        oldRadioConn = radioConn
         oldRigNr = omnirignr
 
         If cbEnableTelnet.Checked Then
@@ -80,12 +80,12 @@ Public Class settings
     ''' settings_Load.
     ''' </summary>
     Private Sub restoreSavedValues()
-        Dim tcip As String
-        Dim tcipo As String
+        Dim tciIP As String
+        Dim tciPort As String
         Dim udpIP As String
         Dim udpPort As String
         Dim callsign As String
-        Dim comment As String
+        Dim showCommentMini As String
         Dim enableUdp As String
         Dim hideintaskbar As String
         Dim hideonclose As String
@@ -106,7 +106,7 @@ Public Class settings
         Dim clublogEmail As String
         Dim clublogPassword As String
         Dim spotcomments As String
-        Dim qrzNonsensePW As String
+        Dim qrzPWDecrypted As String
         Dim defaultComments As String() = {
                 "CQ",
                 "CQ DX",
@@ -127,13 +127,13 @@ Public Class settings
 
 
         'read saved values into form
-        tcip = helper.INI_ReadValueFromFile("TCI", "IP", "", Form1.inifile)
-        tcipo = helper.INI_ReadValueFromFile("TCI", "Port", "", Form1.inifile)
+        tciIP = helper.INI_ReadValueFromFile("TCI", "IP", "", Form1.inifile)
+        tciPort = helper.INI_ReadValueFromFile("TCI", "Port", "", Form1.inifile)
         udpIP = helper.INI_ReadValueFromFile("UDP", "IP", "", Form1.inifile)
         udpPort = helper.INI_ReadValueFromFile("UDP", "Port", "", Form1.inifile)
         enableUdp = helper.INI_ReadValueFromFile("UDP", "Enabled", "", Form1.inifile)
         callsign = helper.INI_ReadValueFromFile("General", "Callsign", "", Form1.inifile)
-        comment = helper.INI_ReadValueFromFile("General", "ShowCommentMini", "", Form1.inifile)
+        showCommentMini = helper.INI_ReadValueFromFile("General", "ShowCommentMini", "", Form1.inifile)
         AdifPath = helper.INI_ReadValueFromFile("General", "AdifPath", "", Form1.inifile)
         radioConn = helper.INI_ReadValueFromFile("General", "RadioConn", "", Form1.inifile)
 
@@ -178,8 +178,8 @@ Public Class settings
         If qrzPassword <> "" Then
             ' Every Encrypt and Decrypt call in this form uses the same key string. Changing it on
             ' one side makes the values already stored unreadable.
-            qrzNonsensePW = Encryptor.Decrypt(qrzPassword, "ENCRYPTION_KEY_PLACEHOLDER")
-            tbQRZPassword.Text = qrzNonsensePW
+            qrzPWDecrypted = Encryptor.Decrypt(qrzPassword, "ENCRYPTION_KEY_PLACEHOLDER")
+            tbQRZPassword.Text = qrzPWDecrypted
         End If
         tbQRZUser.Text = qrzUser
         ' For every flag here, only the exact value "1" checks the box. An empty, missing or any
@@ -195,11 +195,11 @@ Public Class settings
         Else
             cbQRZUpload.Checked = False
         End If
-        Dim qrzNonsense As String = Encryptor.Decrypt(qrzAPIKey, "ENCRYPTION_KEY_PLACEHOLDER")
-        tbQRZAPIKey.Text = qrzNonsense
+        Dim qrzApiKeyDecrypted As String = Encryptor.Decrypt(qrzAPIKey, "ENCRYPTION_KEY_PLACEHOLDER")
+        tbQRZAPIKey.Text = qrzApiKeyDecrypted
 
-        tbTCIIP.Text = tcip
-        tbTCIPort.Text = tcipo
+        tbTCIIP.Text = tciIP
+        tbTCIPort.Text = tciPort
 
 
         tbCallsign.Text = callsign
@@ -294,7 +294,7 @@ Public Class settings
             rbRig1.Checked = False
             rbRig2.Checked = True
         End If
-        If comment = "1" Then
+        If showCommentMini = "1" Then
             cbCommentMini.Checked = True
         Else
             cbCommentMini.Checked = False
@@ -365,8 +365,8 @@ Public Class settings
     ''' every check passed, and btnSave_Click reads the result as a Boolean.
     ''' </summary>
     Private Function saveMySettings()
-        Dim tcip As String
-        Dim tcipo As String
+        Dim tciIP As String
+        Dim tciPort As String
         Dim callsign As String
         Dim udpIP As String
         Dim udpPort As String
@@ -378,9 +378,9 @@ Public Class settings
         Dim AdifPath As String = tbAdifPath.Text
         Dim qrzUser As String
         Dim qrzPassword As String
-        Dim qrzNonsensePW As String
+        Dim qrzPWEncrypted As String
         Dim qrzAPIKey As String
-        Dim qrzNonsenseAPIKey As String
+        Dim qrzApiKeyEncrypted As String
         Dim pstIP As String
         Dim pstPort As String
         Dim Locator As String
@@ -388,8 +388,8 @@ Public Class settings
         Dim udpReceivePort As String = tbUDPReceivePort.Text
 
         'save values into inifile
-        tcip = tbTCIIP.Text
-        tcipo = tbTCIPort.Text
+        tciIP = tbTCIIP.Text
+        tciPort = tbTCIPort.Text
         ' The callsign is stored upper-cased, so "dl1abc" is saved as "DL1ABC".
         callsign = UCase(Me.tbCallsign.Text)
         udpIP = Me.tbUDPIP.Text
@@ -409,7 +409,7 @@ Public Class settings
         ' radioConn was just set from the radio buttons, so this test follows the current
         ' selection rather than the loaded one.
         If radioConn = "TCI" Then
-            If tcip = "" Or tcipo = "" Then
+            If tciIP = "" Or tciPort = "" Then
                 MsgBox("Please enter IP address and port for TCI connection")
                 Return False
             End If
@@ -431,12 +431,12 @@ Public Class settings
         INI_WriteValueToFile("Telnet", "User", telnetUser, Form1.inifile)
         ' The TCI IP and port are checked even when OmniRig is selected, so they must hold valid
         ' values in either mode.
-        If Not (IsIPAddressValid(tcip)) Then
-            MsgBox("IP for TCI " & tcip & " is not valid!")
+        If Not (IsIPAddressValid(tciIP)) Then
+            MsgBox("IP for TCI " & tciIP & " is not valid!")
             Return False
         End If
-        If Not (isValidPort(tcipo)) Then
-            MsgBox("Port TCI " & tcipo & " is not valid!")
+        If Not (isValidPort(tciPort)) Then
+            MsgBox("Port TCI " & tciPort & " is not valid!")
             Return False
         End If
         If cbEnableUDP.Checked Then
@@ -456,8 +456,8 @@ Public Class settings
         ' validated when it is enabled.
         INI_WriteValueToFile("UDP", "IP", udpIP, Form1.inifile)
         INI_WriteValueToFile("UDP", "Port", udpPort, Form1.inifile)
-        INI_WriteValueToFile("TCI", "IP", tcip, Form1.inifile)
-        INI_WriteValueToFile("TCI", "Port", tcipo, Form1.inifile)
+        INI_WriteValueToFile("TCI", "IP", tciIP, Form1.inifile)
+        INI_WriteValueToFile("TCI", "Port", tciPort, Form1.inifile)
         INI_WriteValueToFile("General", "Callsign", callsign, Form1.inifile)
         If cbDebug.Checked Then
             INI_WriteValueToFile("Misc", "Debug", "1", Form1.inifile)
@@ -494,16 +494,16 @@ Public Class settings
             End If
             INI_WriteValueToFile("QRZ", "Enabled", "1", Form1.inifile)
             INI_WriteValueToFile("QRZ", "User", tbQRZUser.Text, Form1.inifile)
-            qrzNonsensePW = Encryptor.Encrypt(qrzPassword, "ENCRYPTION_KEY_PLACEHOLDER")
-            INI_WriteValueToFile("QRZ", "Pw", qrzNonsensePW, Form1.inifile)
+            qrzPWEncrypted = Encryptor.Encrypt(qrzPassword, "ENCRYPTION_KEY_PLACEHOLDER")
+            INI_WriteValueToFile("QRZ", "Pw", qrzPWEncrypted, Form1.inifile)
         Else
             INI_WriteValueToFile("QRZ", "Enabled", "0", Form1.inifile)
             INI_WriteValueToFile("QRZ", "User", tbQRZUser.Text, Form1.inifile)
             ' With query disabled, an empty password clears the stored one, and a non-empty
             ' password is kept encrypted.
             If qrzPassword <> "" Then
-                qrzNonsensePW = Encryptor.Encrypt(qrzPassword, "ENCRYPTION_KEY_PLACEHOLDER")
-                INI_WriteValueToFile("QRZ", "Pw", qrzNonsensePW, Form1.inifile)
+                qrzPWEncrypted = Encryptor.Encrypt(qrzPassword, "ENCRYPTION_KEY_PLACEHOLDER")
+                INI_WriteValueToFile("QRZ", "Pw", qrzPWEncrypted, Form1.inifile)
             Else
                 INI_WriteValueToFile("QRZ", "Pw", "", Form1.inifile)
             End If
@@ -519,38 +519,38 @@ Public Class settings
                 MsgBox("In order to enable QRZ-Upload you have to provide an API key!")
                 Return False
             End If
-            qrzNonsenseAPIKey = Encryptor.Encrypt(qrzAPIKey, "ENCRYPTION_KEY_PLACEHOLDER")
+            qrzApiKeyEncrypted = Encryptor.Encrypt(qrzAPIKey, "ENCRYPTION_KEY_PLACEHOLDER")
             INI_WriteValueToFile("QRZ", "UploadEnabled", "1", Form1.inifile)
-            INI_WriteValueToFile("QRZ", "APIKey", qrzNonsenseAPIKey, Form1.inifile)
+            INI_WriteValueToFile("QRZ", "APIKey", qrzApiKeyEncrypted, Form1.inifile)
         Else
             ' The API key is encrypted and stored even when upload is disabled, so the key
             ' survives turning upload off and on again.
-            qrzNonsenseAPIKey = Encryptor.Encrypt(qrzAPIKey, "ENCRYPTION_KEY_PLACEHOLDER")
+            qrzApiKeyEncrypted = Encryptor.Encrypt(qrzAPIKey, "ENCRYPTION_KEY_PLACEHOLDER")
             INI_WriteValueToFile("QRZ", "UploadEnabled", "0", Form1.inifile)
-            INI_WriteValueToFile("QRZ", "APIKey", qrzNonsenseAPIKey, Form1.inifile)
+            INI_WriteValueToFile("QRZ", "APIKey", qrzApiKeyEncrypted, Form1.inifile)
         End If
 
 
         Dim clublogEmail As String = tbClublogEmail.Text
         Dim clublogPW As String = tbClublogPassword.Text
-        Dim clublogNonsensePW As String
+        Dim clublogPWEncrypted As String
         If cbClublogEnabled.Checked = True Then
             If clublogEmail = "" Or clublogPW = "" Then
                 MsgBox("In order to enable Clublog-Upload you have to provide an email address and password!")
                 Return False
             End If
 
-            clublogNonsensePW = Encryptor.Encrypt(clublogPW, "ENCRYPTION_KEY_PLACEHOLDER")
+            clublogPWEncrypted = Encryptor.Encrypt(clublogPW, "ENCRYPTION_KEY_PLACEHOLDER")
             INI_WriteValueToFile("Clublog", "UploadEnabled", "1", Form1.inifile)
             INI_WriteValueToFile("Clublog", "Email", clublogEmail, Form1.inifile)
-            INI_WriteValueToFile("Clublog", "Password", clublogNonsensePW, Form1.inifile)
+            INI_WriteValueToFile("Clublog", "Password", clublogPWEncrypted, Form1.inifile)
         Else
             ' The Clublog password is likewise stored encrypted when upload is off, so re-enabling
             ' it does not require typing the password again.
-            clublogNonsensePW = Encryptor.Encrypt(clublogPW, "ENCRYPTION_KEY_PLACEHOLDER")
+            clublogPWEncrypted = Encryptor.Encrypt(clublogPW, "ENCRYPTION_KEY_PLACEHOLDER")
             INI_WriteValueToFile("Clublog", "UploadEnabled", "0", Form1.inifile)
             INI_WriteValueToFile("Clublog", "Email", clublogEmail, Form1.inifile)
-            INI_WriteValueToFile("Clublog", "Password", clublogNonsensePW, Form1.inifile)
+            INI_WriteValueToFile("Clublog", "Password", clublogPWEncrypted, Form1.inifile)
         End If
 
         ' telnetEnabled is "1" or "0" here, the same strings stored in oldTelnetState at load, so
@@ -582,18 +582,18 @@ Public Class settings
         ' restartOmniRig and clears restartTCI. TCI at the same IP and port sets neither.
         Form1.restartTCI = False
         Form1.restartOmniRig = False
-        If oldRadionConn <> radioConn Then
+        If oldRadioConn <> radioConn Then
             Form1.restartTCI = True
         End If
-        If oldRadionConn <> radioConn Then
+        If oldRadioConn <> radioConn Then
             Form1.restartOmniRig = True
         End If
-        If radioConn = "TCI" And oldRadionConn = "TCI" Then
+        If radioConn = "TCI" And oldRadioConn = "TCI" Then
             If oldTCIIP <> tbTCIIP.Text Or oldTCIPort <> tbTCIPort.Text Then
                 Form1.restartTCI = True
             End If
         End If
-        If radioConn = "OmniRig" And oldRigNr <> omnirignr And oldRadionConn = "OmniRig" Then
+        If radioConn = "OmniRig" And oldRigNr <> omnirignr And oldRadioConn = "OmniRig" Then
             Form1.restartOmniRig = True
             Form1.restartTCI = False
         End If

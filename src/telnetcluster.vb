@@ -9,7 +9,7 @@ Public Class TelnetCluster
 
     Public receivedspot As Boolean 'do we just have received a spot?
     Private user As String
-    Private mycall As String
+    Private telnetUser As String
     Public connected As Boolean
     Public disconnectrequested As Boolean = False
     Public TelnetManuallyStopped As Boolean = False
@@ -105,8 +105,8 @@ Public Class TelnetCluster
 
                 Logger.WriteDebug("TelnetCluster: TelnetConnectAsync() port=" & port, 0)
                 Logger.WriteDebug("TelnetCluster: TelnetConnectAsync() Connecting to " & host & ":" & port & " ...", 0)
-                mycall = Form1.telnetuser
-                Logger.WriteDebug("TelnetCluster: TelnetConnectAsync() telnet user=" & mycall, 0)
+                telnetUser = Form1.telnetuser
+                Logger.WriteDebug("TelnetCluster: TelnetConnectAsync() telnet user=" & telnetUser, 0)
 
 
                 TelnetClient = New TcpClient
@@ -125,8 +125,8 @@ Public Class TelnetCluster
                 ' read that is still waiting.
                 Await WaitForStringAsync(cts.Token, "login:")
 
-                SendData(mycall, True)
-                Logger.WriteDebug("TelnetCluster: TelnetConnectAsync() login-string received, callsign " & mycall & " sent", 0)
+                SendData(telnetUser, True)
+                Logger.WriteDebug("TelnetCluster: TelnetConnectAsync() login-string received, callsign " & telnetUser & " sent", 0)
 
                 Await WaitForStringAsync(cts.Token, "Hello")
 
@@ -169,14 +169,14 @@ Public Class TelnetCluster
                 ' Warten und den Socket-Zustand überprüfen
                 Await Task.Delay(500)
 
-                Dim isConnected As Boolean = Await Task.Run(
+                Dim peerClosed As Boolean = Await Task.Run(
                     Function()
                         ' Poll mit einer Zeitüberschreitung von 1 Sekunde
                         ' Verfügbare Daten prüfen, um aktive Verbindung sicherzustellen
                         Return TelnetClient.Client.Poll(1000000, SelectMode.SelectRead) AndAlso TelnetClient.Available = 0
                     End Function)
 
-                If isConnected Then
+                If peerClosed Then
                     Dim buffer(1) As Byte
                     ' A zero-byte read confirms the peer closed the connection gracefully. The peek
                     ' leaves any data that arrived meanwhile to the listener.
@@ -215,8 +215,8 @@ Public Class TelnetCluster
         Dim client As TcpClient = TelnetClient
         Dim closeOnCancel As CancellationTokenRegistration = ct.Register(Sub() client.Close())
         Do While Not returnString.Contains(targetString) And Not ct.IsCancellationRequested
-            Dim readed As Integer = Await ThisStream.ReadAsync(buffer, 0, buffer.Length)
-            returnString = returnString & Encoding.ASCII.GetString(buffer, 0, readed)
+            Dim bytesRead As Integer = Await ThisStream.ReadAsync(buffer, 0, buffer.Length)
+            returnString = returnString & Encoding.ASCII.GetString(buffer, 0, bytesRead)
         Loop
         closeOnCancel.Dispose()
         ' connected is set only once "Hello" arrives, whatever target was awaited; if time runs
@@ -240,21 +240,21 @@ Public Class TelnetCluster
                     Dim buffer(1023) As Byte
                     Dim buffsize As New ArraySegment(Of Byte)(buffer)
                     Dim returnString As String
-                    Dim depth As Double = 0
+                    Dim bytesAvailable As Double = 0
                     ' Drains every queued byte before going back to the 100 ms poll.
                     Do
                         returnString = ""
-                        depth = TelnetClient.Available
+                        bytesAvailable = TelnetClient.Available
 
-                        ' VB arrays take an upper bound, so this allocates depth+1 bytes. For
+                        ' VB arrays take an upper bound, so this allocates bytesAvailable+1 bytes. For
                         ' Available = 200 there are 201 slots and 200 are read.
-                        Dim buf(depth) As Byte
-                        If depth > 0 Then
+                        Dim buf(bytesAvailable) As Byte
+                        If bytesAvailable > 0 Then
 
                             Thread.Sleep(100)
-                            ThisStream.Read(buf, 0, depth)
+                            ThisStream.Read(buf, 0, bytesAvailable)
                             Thread.Sleep(50)
-                            returnString = Encoding.ASCII.GetString(buf, 0, depth)
+                            returnString = Encoding.ASCII.GetString(buf, 0, bytesAvailable)
                             ' Cluster acknowledgements are removed before parsing so they do not
                             ' reach the spot regex.
                             returnString = returnString.Replace("Operation successful", "")
@@ -294,7 +294,7 @@ Public Class TelnetCluster
 
 
                         End If
-                    Loop While depth > 0
+                    Loop While bytesAvailable > 0
                 Else
                     Exit Do
                 End If

@@ -60,8 +60,8 @@ Public Class updater
                 System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
                 newestVersion = Await client.GetStringAsync(versionUrl)
                 ' Negative means the server's version is newer than this build.
-                Dim version As Integer = CompareVersions(Application.ProductVersion, newestVersion)
-                If version < 0 Then
+                Dim versionComparison As Integer = CompareVersions(Application.ProductVersion, newestVersion)
+                If versionComparison < 0 Then
                     ' Both branches run the same steps. The Invoke branch runs them on the form's
                     ' UI thread.
                     If InvokeRequired Then
@@ -114,7 +114,7 @@ Public Class updater
                         BringToFront()
                     End If
 
-                ElseIf version > 0 Then
+                ElseIf versionComparison > 0 Then
                     'My Version is newer than on the server: pre-release
                     Form1.Text = "P R E R E L E A S E   " + Form1.Text
                 Else
